@@ -108,10 +108,10 @@ Public Class cBDOracle
 
   Public Overrides Sub ClearPool()
     If mdbconnection IsNot Nothing Then
-      Oracle.ManagedDataAccess.Client.OracleConnection.ClearPool(mdbconnection)
+      Global.Oracle.ManagedDataAccess.Client.OracleConnection.ClearPool(mdbconnection)
 
       If TypeOf mdbconnection Is Oracle.ManagedDataAccess.Client.OracleConnection Then
-        Oracle.ManagedDataAccess.Client.OracleConnection.ClearPool(mdbconnection)
+        Global.Oracle.ManagedDataAccess.Client.OracleConnection.ClearPool(mdbconnection)
       End If
 
     End If
@@ -148,7 +148,7 @@ Public Class cBDOracle
   End Function
 
   Protected Overrides Function GetApropiateBufferParameter(ByVal NombreParametro As String) As System.Data.Common.DbParameter
-    Return New Oracle.ManagedDataAccess.Client.OracleParameter(NombreParametro, Oracle.ManagedDataAccess.Client.OracleDbType.Blob)
+    Return New Oracle.ManagedDataAccess.Client.OracleParameter(NombreParametro, Global.Oracle.ManagedDataAccess.Client.OracleDbType.Blob)
   End Function
 
   Protected Overrides Function GetApropiateCommandBulider(ByRef DataAdapter As System.Data.Common.DbDataAdapter) As System.Data.Common.DbCommandBuilder

@@ -84,7 +84,7 @@ Public Class cBDPgSQL
         If mdbconnection IsNot Nothing Then
             ' This requires mdbconnection to be an Npgsql connection. It does nothing before the
             ' first Abrir.
-            CType(mdbconnection, Npgsql.NpgsqlConnection).ClearPool()
+            Npgsql.NpgsqlConnection.ClearPool(CType(mdbconnection, Npgsql.NpgsqlConnection))
         End If
     End Sub
 

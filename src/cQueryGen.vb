@@ -1633,7 +1633,7 @@ Public Class cQueryGen
             BC.Condiciones.Add(_Str2BooleanExpresion(StrCond.Trim.Substring(4)))
             Return BC
         End If
-        Dim A() As String = Split(StrCond.Trim, sep, -1, CompareMethod.Text)
+        Dim A() As String = Strings.Split(StrCond.Trim, sep, -1, CompareMethod.Text)
         For I As Integer = 0 To A.Length - 1
             BC.Condiciones.Add(_Str2SimpleCond(A(I)))
         Next

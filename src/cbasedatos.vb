@@ -600,10 +600,10 @@ Public Class cbasedatos
                 If aux.Value Is System.DBNull.Value OrElse aux.Value Is Nothing Then
                     cad &= "NULL;"
                 Else
-                    cad &= _UtilCr.cUtilCadena.SQL(aux.Value.ToString, Not IsNumeric(aux.Value), -1)
+                    cad &= cUtilCadena.SQL(aux.Value.ToString, Not IsNumeric(aux.Value), -1)
                 End If
             Else
-                cad = Clave & "=" & _UtilCr.cUtilCadena.SQL(aParam.ToString, Not IsNumeric(aParam), -1)
+                cad = Clave & "=" & cUtilCadena.SQL(aParam.ToString, Not IsNumeric(aParam), -1)
             End If
 
             Res = Res & vbCrLf & cad

@@ -1,0 +1,54 @@
+''' <summary>
+''' Opens the test database named by the COMUNES_PG setting (an Npgsql connection string), as a
+''' caller does: through cbasedatos.GetApropiateBDObject.
+''' </summary>
+Public Module Db
+
+    Public Function CadenaPg() As String
+        Dim Cadena As String = Environment.GetEnvironmentVariable("COMUNES_PG")
+        If String.IsNullOrEmpty(Cadena) Then Throw New InvalidOperationException("COMUNES_PG is not set; .ci/run sets it.")
+        Return Cadena
+    End Function
+
+    Public Function Abrir(ByVal Conexion As enumtipoconexion, ByVal TipoBD As enumtipoBaseDeDatos, Optional ByVal Cadena As String = Nothing) As cbasedatos
+        Dim BD As cbasedatos = cbasedatos.GetApropiateBDObject(New cConexionString(If(Cadena, CadenaPg()), eEstilocadenadeconexion.dotnet, Conexion, TipoBD))
+        Assert.True(BD.Abrir())
+        Return BD
+    End Function
+
+    Public Function AbrirPg() As cbasedatos
+        Return Abrir(enumtipoconexion.PostgreSQL, enumtipoBaseDeDatos.PostgreSQL)
+    End Function
+
+    Public Function AbrirOracle() As cbasedatos
+        Return Abrir(enumtipoconexion.oracle, enumtipoBaseDeDatos.oracle)
+    End Function
+
+    ''' <summary>
+    ''' Name, value, name, value... as the parameter dictionary the cbasedatos methods take.
+    ''' </summary>
+    Public Function Parametros(ByVal ParamArray Pares() As Object) As Dictionary(Of String, Object)
+        Dim D As New Dictionary(Of String, Object)
+        For I As Integer = 0 To Pares.Length - 1 Step 2
+            D.Add(CStr(Pares(I)), Pares(I + 1))
+        Next
+        Return D
+    End Function
+
+    ''' <summary>
+    ''' Runs Prueba on a new table of the given columns under a unique name; the table is dropped
+    ''' and the connection closed afterwards.
+    ''' </summary>
+    Public Sub ConTabla(ByVal BD As cbasedatos, ByVal Columnas As String, ByVal Prueba As Action(Of String))
+        Dim Tabla As String = "t_" & Guid.NewGuid.ToString("N").Substring(0, 12)
+        BD.EjecutarComando("CREATE TABLE " & Tabla & " (" & Columnas & ")")
+        Try
+            Prueba(Tabla)
+        Finally
+            BD.lanzarexcepciones = False
+            BD.EjecutarComando("DROP TABLE " & Tabla)
+            BD.Cerrar()
+        End Try
+    End Sub
+
+End Module
