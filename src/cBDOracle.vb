@@ -136,7 +136,7 @@ Public Class cBDOracle
 
   Protected Overrides Function GetApropiateDataAdapter(Optional ByVal TxtSql As String = "") As Data.Common.DbDataAdapter
     If TxtSql = "" Then Return New Oracle.ManagedDataAccess.Client.OracleDataAdapter()
-    Return New Oracle.ManagedDataAccess.Client.OracleDataAdapter(TxtSql, CType(mdbconnection, Oracle.ManagedDataAccess.Client.OracleConnection))
+    Return New Oracle.ManagedDataAccess.Client.OracleDataAdapter(TratamientoSQL(TxtSql), CType(mdbconnection, Oracle.ManagedDataAccess.Client.OracleConnection))
   End Function
   Protected Overrides Function GetApropiateDataAdapter(ByVal aDBComand As Data.Common.DbCommand) As Data.Common.DbDataAdapter
     If aDBComand Is Nothing Then Return GetApropiateDataAdapter("")
@@ -144,7 +144,7 @@ Public Class cBDOracle
   End Function
 
   Public Overrides Function GetApropiateCommand(TxtSql As String, Optional ByVal Transaction As System.Data.Common.DbTransaction = Nothing) As Data.Common.DbCommand
-    Return New Oracle.ManagedDataAccess.Client.OracleCommand(TxtSql, CType(mdbconnection, Oracle.ManagedDataAccess.Client.OracleConnection))
+    Return New Oracle.ManagedDataAccess.Client.OracleCommand(TratamientoSQL(TxtSql), CType(mdbconnection, Oracle.ManagedDataAccess.Client.OracleConnection))
   End Function
 
   Protected Overrides Function GetApropiateBufferParameter(ByVal NombreParametro As String) As System.Data.Common.DbParameter

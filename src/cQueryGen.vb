@@ -793,6 +793,46 @@ Public Class cQueryGen
     Protected Overridable Function Expresion(ByVal aExp As cExpFuncion) As String
         Return aExp.Nombre
     End Function
+    ''' <summary>
+    ''' The standard SQL the dialects share for a function: COUNT(*), CASE with pairs of condition
+    ''' and value and an ELSE value when the count is odd, an operator between its operands (with
+    ''' OpConcat for OpCONCAT), and otherwise Funcion(p1, p2, ...). Operands that are conditions are
+    ''' rendered as conditions.
+    ''' </summary>
+    ''' <summary>
+    ''' The accented vowels and their plain letters, position by position, for TRANSLATEACCENTMARK.
+    ''' </summary>
+    Protected Const ACENTOS As String = "áàäâéèëêíìïîóòöôúùüûÁÀÄÂÉÈËÊÍÌÏÎÓÒÖÔÚÙÜÛ"
+    Protected Const SINACENTOS As String = "aaaaeeeeiiiioooouuuuAAAAEEEEIIIIOOOOUUUU"
+
+    Protected Function ExpresionFuncionEstandar(ByVal aExp As cExpFuncion, ByVal P As List(Of String), ByVal OpConcat As String) As String
+        Select Case aExp.Funcion
+            Case cExpFuncion.FCOUNTX
+                Return "COUNT(*)"
+            Case cExpFuncion.FCASEWHEN
+                Dim S As String = "CASE"
+                For I As Integer = 0 To P.Count - 2 Step 2
+                    S &= " WHEN " & P(I) & " THEN " & P(I + 1)
+                Next
+                If P.Count Mod 2 = 1 Then S &= " ELSE " & P(P.Count - 1)
+                Return S & " END"
+            Case cExpFuncion.OpCONCAT
+                Return "(" & String.Join(" " & OpConcat & " ", P) & ")"
+            Case cExpFuncion.OpSUMA, cExpFuncion.OpRESTA, cExpFuncion.OpMULTIPLICA, cExpFuncion.OpDIVIDE, cExpFuncion.OpMODULO
+                Return "(" & String.Join(" " & aExp.Funcion & " ", P) & ")"
+            Case Else
+                Return aExp.Funcion & "(" & String.Join(", ", P) & ")"
+        End Select
+    End Function
+
+    Protected Function ParametrosComoTexto(ByVal aExp As cExpFuncion) As List(Of String)
+        Dim P As New List(Of String)
+        For Each E As cExp In aExp.ParametrosDeFuncion
+            P.Add(AddBooleanExpresion(E))
+        Next
+        Return P
+    End Function
+
     Protected Overridable Function Expresion(ByVal aExp As cExpCol) As String
         Dim C As String
         If cUtilCadena.IsNull(aExp.Table) Then
@@ -1182,12 +1222,12 @@ Public Class cQueryGen
     End Function
 
     ''' <summary>
-    ''' A name is assigned here as well if it is still empty. The bound value is Value, so Nothing
-    ''' binds as DBNull.
+    ''' A name is assigned here as well if it is still empty. The bound value is Value as PrepareParam
+    ''' gives it, so Nothing binds as DBNull.
     ''' </summary>
     Protected Overridable Sub pAddParameter(ByVal aSel As cSelect_, ByVal aP As cQueryGen.cParam)
         If cUtilCadena.IsNull(aP.Nombre) Then aP.Nombre = NewParamName()
-        aSel.Paramters.Add(aP.Nombre, aP.Value)
+        aSel.Paramters.Add(aP.Nombre, PrepareParam(aP))
     End Sub
 
     ''' <summary>
@@ -1345,15 +1385,15 @@ Public Class cQueryGen
     End Sub
 
     ''' <summary>
-    ''' Written as "DELETE table WHERE ..." with no FROM. An empty WhereCondition writes no WHERE
-    ''' clause, so every row is targeted.
+    ''' Written as "DELETE FROM table WHERE ...", which every dialect reads. An empty WhereCondition
+    ''' writes no WHERE clause, so every row is targeted.
     ''' </summary>
     Public Overridable Function Build_Delete() As cSelect_
         Dim Sel As New cSelect_
         Dim SQL As New StringBuilder
         Dim StParam As String
         pNameAllParams()
-        SQL.Append("DELETE " + Me.Table)
+        SQL.Append("DELETE FROM " + Me.Table)
         If WhereCondition IsNot Nothing AndAlso WhereCondition.Condiciones.Count > 0 Then
             ' Where
             SQL.Append(" WHERE ")
@@ -1419,8 +1459,20 @@ Public Class cQueryGen
         End Select
     End Function
 
+    ''' <summary>
+    ''' The value is sent as the type the parameter declares, since a database such as PostgreSQL
+    ''' does not compare a column with a value of another type ("integer = text"). Other types, and
+    ''' DBNull, go as they are.
+    ''' </summary>
     Public Overridable Function PrepareParam(ByVal aParam As cParam) As Object
-        Return aParam.Value
+        Dim V As Object = aParam.Value
+        If V Is DBNull.Value Then Return V
+        Select Case aParam.TipoDato
+            Case eTipoDato.ValInt : Return CLng(V)
+            Case eTipoDato.ValDec : Return CDec(V)
+            Case eTipoDato.ValStr, eTipoDato.ValText : Return CStr(V)
+            Case Else : Return V
+        End Select
     End Function
 
     Protected pFinalSQL As String = String.Empty

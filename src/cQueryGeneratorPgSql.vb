@@ -15,5 +15,69 @@ Public Class cQueryGeneratorPgSql
     End Function
 
 #End Region
+#Region "****************dialecto"
+
+    ''' <summary>
+    ''' cBDPgSQL binds the bare name, which Npgsql finds as "@name" in the text. ODBC binds in order
+    ''' and marks every parameter with "?".
+    ''' </summary>
+    Protected Overrides Function Expresion(ByVal aPar As cParam) As String
+        If TypeOf aPar Is cParam2Insert_Expr Then Return MyBase.Expresion(aPar)
+        Return If(MiDb.TipoConexion = enumtipoconexion.odbc, "?", "@" & aPar.Nombre)
+    End Function
+
+    ''' <summary>
+    ''' The row limit goes at the end as LIMIT n, not after SELECT.
+    ''' </summary>
+    Protected Overrides Function PrepareTop() As String
+        Return String.Empty
+    End Function
+
+    Public Overrides Function pStrBuild_SQL_(ByRef Build_SQL As cSelect_) As String
+        Dim SQL As String = MyBase.pStrBuild_SQL_(Build_SQL)
+        If Me.Top > 0 Then SQL &= " LIMIT " & Me.Top.ToString
+        Return SQL
+    End Function
+
+    Protected Overrides Function PrepareNBColumnPart(ByVal Nombre As String) As String
+        Dim NB As String = Nombre.Trim
+        If NB.Contains(" ") And Not NB.StartsWith("""") Then NB = """" & NB & """"
+        Return NB
+    End Function
+
+    ''' <summary>
+    ''' The ADD_* functions take the date first and the amount second.
+    ''' </summary>
+    Protected Overrides Function Expresion(ByVal aExp As cExpFuncion) As String
+        Dim P As List(Of String) = ParametrosComoTexto(aExp)
+        Select Case aExp.Funcion
+            Case cExpFuncion.FGETDATE : Return "NOW()"
+            Case cExpFuncion.FFORMATOFECHA_ACTUAL : Return "CAST(TO_CHAR(NOW(), 'YYYYMMDD') AS INTEGER)"
+            Case cExpFuncion.FFORMATOFECHAHORA_ACTUAL : Return "CAST(TO_CHAR(NOW(), 'YYYYMMDDHH24MI') AS BIGINT)"
+            Case cExpFuncion.FFORMATOFECHAHORASEGUNDOS_ACTUAL : Return "CAST(TO_CHAR(NOW(), 'YYYYMMDDHH24MISS') AS BIGINT)"
+            Case cExpFuncion.FGUID : Return "gen_random_uuid()"
+            Case cExpFuncion.FISNULL : Return "COALESCE(" & String.Join(", ", P) & ")"
+            Case cExpFuncion.FDATALENGTH : Return "OCTET_LENGTH(" & P(0) & ")"
+            Case cExpFuncion.FINT_TO_CHAR : Return "CAST(" & P(0) & " AS VARCHAR)"
+            Case cExpFuncion.FTO_MAXCHAR : Return "CAST(" & P(0) & " AS TEXT)"
+            Case cExpFuncion.FCHAR_TO_INT : Return "CAST(" & P(0) & " AS INTEGER)"
+            Case cExpFuncion.FCHAR_TO_NUMERIC : Return "CAST(" & P(0) & " AS NUMERIC)"
+            Case cExpFuncion.FADD_YEAR, cExpFuncion.FADD_MONTH, cExpFuncion.FADD_DAY, cExpFuncion.FADD_HOUR, cExpFuncion.FADD_MINUTE, cExpFuncion.FADD_SECOND
+                Return "(" & P(0) & " + (" & P(1) & ") * INTERVAL '1 " & aExp.Funcion.Substring(4).ToLower & "')"
+            Case cExpFuncion.FYEAR, cExpFuncion.FMONTH, cExpFuncion.FDAY : Return "EXTRACT(" & aExp.Funcion & " FROM " & P(0) & ")"
+            Case cExpFuncion.FTRANSLATEACCENTMARK : Return "TRANSLATE(" & P(0) & ", " & cUtilCadena.SQL(ACENTOS) & ", " & cUtilCadena.SQL(SINACENTOS) & ")"
+            Case Else : Return ExpresionFuncionEstandar(aExp, P, "||")
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' PostgreSQL runs the insert and hands back the new id in one statement.
+    ''' </summary>
+    Public Overrides Function QueryNewId(ByVal AutonumericIdentityColumn As String) As String
+        If cUtilCadena.IsNull(AutonumericIdentityColumn) Then Return String.Empty
+        Return " RETURNING " & AutonumericIdentityColumn
+    End Function
+
+#End Region
 
 End Class

@@ -16,6 +16,25 @@ Public Module Db
         Return BD
     End Function
 
+    ''' <summary>
+    ''' The same server through unixODBC's "PostgreSQL Unicode" driver.
+    ''' </summary>
+    Public Function CadenaOdbc() As String
+        Dim B As New Npgsql.NpgsqlConnectionStringBuilder(CadenaPg())
+        Return String.Format("Driver={{PostgreSQL Unicode}};Server={0};Port={1};Database={2};Uid={3};Pwd={4}", B.Host, B.Port, B.Database, B.Username, B.Password)
+    End Function
+
+    ''' <summary>
+    ''' PostgreSQL itself, or through ODBC, or through the Oracle class on its stand-in.
+    ''' </summary>
+    Public Function AbrirCon(ByVal Conexion As enumtipoconexion) As cbasedatos
+        Select Case Conexion
+            Case enumtipoconexion.odbc : Return Abrir(enumtipoconexion.odbc, enumtipoBaseDeDatos.PostgreSQL, CadenaOdbc())
+            Case enumtipoconexion.oracle : Return AbrirOracle()
+            Case Else : Return AbrirPg()
+        End Select
+    End Function
+
     Public Function AbrirPg() As cbasedatos
         Return Abrir(enumtipoconexion.PostgreSQL, enumtipoBaseDeDatos.PostgreSQL)
     End Function
@@ -34,6 +53,22 @@ Public Module Db
         Next
         Return D
     End Function
+
+    ''' <summary>
+    ''' One INSERT per row through the database's own query generator, values as parameters.
+    ''' </summary>
+    Public Sub Insertar(ByVal BD As cbasedatos, ByVal Tabla As String, ByVal Columnas As String, ByVal ParamArray Filas()() As Object)
+        Dim Nombres() As String = Columnas.Split(","c)
+        For Each Fila As Object() In Filas
+            Dim Q As cQueryGen = BD.NewQueryGenerator
+            Q.TipoOperacion = cQueryGen.eTipoOperacion.ToInsert_
+            Q.Table = Tabla
+            For I As Integer = 0 To Nombres.Length - 1
+                Q.AddValue(String.Empty, Fila(I), cQueryGen.eTipoDato.Genrico, Nombres(I).Trim)
+            Next
+            Q.Build_And_Execute()
+        Next
+    End Sub
 
     ''' <summary>
     ''' Runs Prueba on a new table of the given columns under a unique name; the table is dropped
