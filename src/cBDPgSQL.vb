@@ -89,7 +89,8 @@ Public Class cBDPgSQL
     End Sub
 
     Public Overrides Sub AddParameter(ByVal cmd As System.Data.Common.DbCommand, ByVal nombre As String, ByVal value As Object)
-        CType(cmd, Npgsql.NpgsqlCommand).Parameters.AddWithValue(nombre, value)
+        ' Nothing is sent as DBNull, as the other providers do.
+        CType(cmd, Npgsql.NpgsqlCommand).Parameters.AddWithValue(nombre, If(value, DBNull.Value))
     End Sub
 
     Public Overrides Sub DataAdapter_CommandTimeOut(ByVal da As System.Data.Common.DataAdapter, ByVal timeout As Integer)
@@ -211,13 +212,16 @@ Public Class cBDPgSQL
         Return m_Version
     End Function
 
+    ' Cached apart from m_Version, which holds the short version.
+    Protected m_VersionFull As String = Nothing
+
     Public Overrides Function versionFull() As String
-        If m_Version IsNot Nothing Then Return m_Version
+        If m_VersionFull IsNot Nothing Then Return m_VersionFull
         Dim sql As String = "SELECT VERSION()"
         Dim aselect As New _Comunes.cSelect_(Me, sql)
-        m_Version = aselect.Campo(0).ToString
+        m_VersionFull = aselect.Campo(0).ToString
 
-        Return m_Version
+        Return m_VersionFull
     End Function
 
     Protected Overrides Sub pGetSchemaName()
@@ -448,6 +452,11 @@ Public Class cBDPgSQL
 
         End Get
     End Property
+
+    Public Overrides Function Declare_BINARY_Column() As String
+        ' Binaries are kept as bytea, the type GetApropiateBufferParameter sends.
+        Return "BYTEA"
+    End Function
 
     Public Overrides ReadOnly Property TamanioMaximoNombre() As Integer
         Get

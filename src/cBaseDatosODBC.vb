@@ -130,7 +130,8 @@ Public Class cBaseDatosODBC
         Try
             ' WhereCond is appended verbatim and must include its own WHERE keyword; when
             ' empty, every row is updated.
-            Dim sSql As String = "UPDATE " & TableName & " SET " & FieldName & "=@BUFFERIMG " & WhereCond
+            ' ODBC marks its parameters with "?" and binds them in order.
+            Dim sSql As String = "UPDATE " & TableName & " SET " & FieldName & "=? " & WhereCond
             Dim cmd As System.Data.Common.DbCommand = GetApropiateCommand(sSql)
             Dim p As System.Data.Common.DbParameter = GetApropiateBufferParameter("@BUFFERIMG")
             cmd.Parameters.Add(p)

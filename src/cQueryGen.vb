@@ -723,8 +723,12 @@ Public Class cQueryGen
         Return Guid.NewGuid.ToString
     End Function
 
+    ''' <summary>
+    ''' The name of the connection's database. cbasedatos.BDName asks here, so this must not ask it
+    ''' back.
+    ''' </summary>
     Public Overridable Function BDName() As String
-        Return MiDb.BDName
+        Return MiDb.DataBaseName
     End Function
 
     ''' <summary>
@@ -1631,15 +1635,15 @@ Public Class cQueryGen
         Nombre = StrExp.Trim
         If StrExp.ToUpper.Contains(" AS ") Then
             StrExp = Replace(StrExp, " as ", " AS ", 1, -1, CompareMethod.Text)
-            Dim A As String() = StrExp.Split(" AS ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-            If A.Length > 2 Then
-                Nombre = A(0)
-                AliasAs = A(1)
+            Dim A As String() = StrExp.Split(New String() {" AS "}, StringSplitOptions.RemoveEmptyEntries)
+            If A.Length > 1 Then
+                Nombre = A(0).Trim
+                AliasAs = A(1).Trim
             End If
         End If
         If Nombre.Contains(".") Then
             Dim AA As String() = Nombre.Split("."c)
-            If AA.Length > 2 Then
+            If AA.Length > 1 Then
                 Table = AA(0)
                 Nombre = AA(1)
             End If

@@ -79,7 +79,10 @@ Public Class cQuerySet
                 If IsNull(aQ.DbgInfo) Then aQ.DbgInfo = Me.DbgInfo
 
                 'Los nombres de parametros que se renombran los modificamos ...
-                For Each aParam As cQueryGen.cParam In aQ.Parameters
+                ' A first Build gives the unnamed parameters and values their names, so each keeps
+                ' its own name under the prefix.
+                aQ.Build()
+                For Each aParam As cQueryGen.cParam In aQ.Parameters.Concat(aQ.Values)
                     ' Parameters are renamed in place with the query's position, e.g. "ID" in the
                     ' second query becomes "PSET2ID", so names from different queries cannot
                     ' collide in one script.

@@ -123,7 +123,7 @@ Public Class cSelectPaginacionEnBD_
             Me.Open_(Me.pBaseDatos, NewSQL, Me.pTimeout, Me.pDbgTipo, Me.pInfo)
 
             Me.NumRowsRealesEnTotal = 0
-            If Not Me.m_DataTable Is Nothing AndAlso Me.m_DataTable.Rows.Count >= 0 Then
+            If Not Me.m_DataTable Is Nothing AndAlso Me.m_DataTable.Rows.Count > 0 Then
                 ' The fallback Me.Count reads the 0 just assigned, so a page without rows leaves
                 ' the total at 0.
                 Me.NumRowsRealesEnTotal = CType(Me.CampoNumSiExiste("QUERYPAGINATION_TOTALCOUNT", Me.Count), Integer)

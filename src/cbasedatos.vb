@@ -538,9 +538,8 @@ Public Class cbasedatos
 
                 'to debug
                 If Not (de Is Nothing) Then
-                    ' TimeSpan.Milliseconds is only the 0-999 part of the interval, so a 2.3 s
-                    ' query records 300.
-                    de.Mseg = hola.Milliseconds
+                    ' The whole interval in milliseconds, so a 2.3 s query records 2300.
+                    de.Mseg = CInt(hola.TotalMilliseconds)
                 End If
 
                 Return dt
@@ -561,12 +560,12 @@ Public Class cbasedatos
     End Function
     Public Function AbrirSelect(ByVal txtSql As String, ByVal TimeOut As Integer, ByVal ForzarRollback As Boolean, _
                                 ByVal Info As String, ByVal parametros As IDictionary) As DataTable
-        Return AbrirSelect(txtSql, TimeOut, ForzarRollback, CDebugItem.eTipoCodigo._Sin_Definir, String.Empty, _
+        Return AbrirSelect(txtSql, TimeOut, ForzarRollback, CDebugItem.eTipoCodigo._Sin_Definir, Info, _
                            parametros)
     End Function
     Public Function AbrirSelect(ByVal txtSql As String, ByVal TimeOut As Integer, ByVal ForzarRollback As Boolean, _
                                   ByVal Info As String) As DataTable
-        Return AbrirSelect(txtSql, TimeOut, ForzarRollback, CDebugItem.eTipoCodigo._Sin_Definir, String.Empty, Nothing)
+        Return AbrirSelect(txtSql, TimeOut, ForzarRollback, CDebugItem.eTipoCodigo._Sin_Definir, Info, Nothing)
     End Function
 
     Public Function AbrirSelect(ByVal txtSql As String, ByVal TimeOut As Integer, ByVal ForzarRollback As Boolean) As DataTable
@@ -658,7 +657,7 @@ Public Class cbasedatos
 
                 'to debug
                 If Not (de Is Nothing) Then
-                    de.Mseg = hola.Milliseconds
+                    de.Mseg = CInt(hola.TotalMilliseconds)
                 End If
 
                 Return ds
@@ -776,7 +775,7 @@ Public Class cbasedatos
 
             'to debug
             If Not (de Is Nothing) Then
-                de.Mseg = hola.Milliseconds
+                de.Mseg = CInt(hola.TotalMilliseconds)
             End If
 
             Return reg
@@ -856,7 +855,8 @@ Public Class cbasedatos
 
     Public Function EjecutarComandoLOG(ByVal Q As cQueryGen) As Integer
         Dim x As cSelect_ = Q.Build
-        Return CInt(EjecutarComandoLOG(x, Q.TimeOut, Q.DbgTipo, Q.DbgInfo))
+        ' A statement that returns no row gives "", which counts as 0.
+        Return CInt(Val(EjecutarComandoLOG(x, Q.TimeOut, Q.DbgTipo, Q.DbgInfo)))
     End Function
 
     Public Function EjecutarEscalar(ByVal sql As String, ByRef escalar As Object, Optional ByVal timeout As Integer = -1, Optional ByVal forzarRollback As Boolean = False) As Boolean
@@ -964,7 +964,7 @@ Public Class cbasedatos
             Me.DataAdapter_FillDataTable(da, atable)
 
             Dim te As TimeSpan = DateTime.Now - FHDesdeSelect
-            If Not (de Is Nothing) Then de.Mseg = te.Milliseconds
+            If Not (de Is Nothing) Then de.Mseg = CInt(te.TotalMilliseconds)
 
         Catch ex As Exception
             atable = Nothing
@@ -1011,7 +1011,7 @@ Public Class cbasedatos
             ' are not recorded in exception.
             If archivobinario.Length > 0 Then
                 Dim filein As New FileInfo(rutafichero.Trim)
-                file = filein.OpenWrite
+                file = filein.Create
                 file.Write(archivobinario, 0, Convert.ToInt32(archivobinario.Length))
                 file.Flush()
                 Return True
@@ -1140,7 +1140,7 @@ Public Class cbasedatos
 
                 'ok, ahora toca grabar a fichero
                 Dim filein As New FileInfo(RutaFichero.Trim)
-                file = filein.OpenWrite
+                file = filein.Create
                 file.Write(Tmpbytes, 0, Convert.ToInt32(Tmpbytes.Length))
                 file.Flush()
                 Return True
@@ -1542,14 +1542,14 @@ Public Class cbasedatos
         Return "NUMERIC(10,0)"
     End Function
     Public Overridable Function Declare_CIBFECHAHORA_Column() As String
-        Return ("NUMERIC(14,0)")
+        Return ("NUMERIC(12,0)")
     End Function
 
     Public Overridable Function Declare_CIBFECHAHORASEGUNDOS_Column() As String
-        Return ("NUMERIC(4,0)")
+        Return ("NUMERIC(14,0)")
     End Function
     Public Overridable Function Declare_CIBHORA_Column() As String
-        Return ("NUMERIC(12,0)")
+        Return ("NUMERIC(4,0)")
     End Function
     Public Overridable Function Declare_BOOLEAN_Column() As String
         Return ("NUMERIC(1,0)")
@@ -1564,12 +1564,12 @@ Public Class cbasedatos
 
     Public Overridable Function Declare_VARCHAR_Column(ByVal Tamano As Integer) As String
         ' A size of 0 or less uses 255.
-        Return "VARCHAR(" & IIf(Tamano > 0, Tamano.ToString, "255")
+        Return "VARCHAR(" & IIf(Tamano > 0, Tamano.ToString, "255") & ")"
     End Function
 
     Public Overridable Function Declare_CHAR_Column(ByVal Tamano As Integer) As String
         ' A size of 0 or less uses 1.
-        Return "CHAR(" & IIf(Tamano > 0, Tamano.ToString, "1")
+        Return "CHAR(" & IIf(Tamano > 0, Tamano.ToString, "1") & ")"
     End Function
 
     Public Overridable Function Declare_TEXT_Column() As String

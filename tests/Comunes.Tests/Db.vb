@@ -71,6 +71,18 @@ Public Module Db
     End Sub
 
     ''' <summary>
+    ''' One column of every row from the cursor's position on, as text.
+    ''' </summary>
+    Public Function Columna(ByVal Sel As cSelect_, Optional ByVal Col As Object = 0) As List(Of String)
+        Dim L As New List(Of String)
+        Do While Not Sel.EOF
+            L.Add(Sel.Campo(Col).ToString)
+            Sel.MoveNext()
+        Loop
+        Return L
+    End Function
+
+    ''' <summary>
     ''' Runs Prueba on a new table of the given columns under a unique name; the table is dropped
     ''' and the connection closed afterwards.
     ''' </summary>

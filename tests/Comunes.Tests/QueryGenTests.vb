@@ -20,22 +20,13 @@ Public Class QueryGenTests
             End Sub)
     End Sub
 
-    Private Shared Function Columna(ByVal Sel As cSelect_, ByVal Col As Object) As List(Of String)
-        Dim L As New List(Of String)
-        Do While Not Sel.EOF
-            L.Add(Sel.Campo(Col).ToString)
-            Sel.MoveNext()
-        Loop
-        Return L
-    End Function
-
     <Theory>
     <InlineData(enumtipoconexion.PostgreSQL)>
     <InlineData(enumtipoconexion.odbc)>
     <InlineData(enumtipoconexion.oracle)>
     Public Sub SelectAllRowsHonoursTopAndOrderBy(ByVal Conexion As enumtipoconexion)
         Dim BD As cbasedatos = Db.AbrirCon(Conexion)
-        ConDatos(BD, Sub(Tabla) Assert.Equal({"3", "2"}, Columna(BD.Select_AllRows(Tabla, 2, "id DESC", -1, CDebugItem.eTipoCodigo._Sin_Definir, ""), "id")))
+        ConDatos(BD, Sub(Tabla) Assert.Equal({"3", "2"}, Db.Columna(BD.Select_AllRows(Tabla, 2, "id DESC", -1, CDebugItem.eTipoCodigo._Sin_Definir, ""), "id")))
     End Sub
 
     <Theory>
@@ -49,9 +40,9 @@ Public Class QueryGenTests
                 ' A case-sensitive database is searched through LOWER; ODBC's class reports itself
                 ' case-insensitive and compares as given.
                 Dim PorNombre As cSelect_ = BD.Select_ListOfColumnXId(Tabla, -1, "id", "nombre", If(BD.CaseSensitive, "ANA", "Ana"), Q.eTipoDato.ValStr, "id", -1, CDebugItem.eTipoCodigo._Sin_Definir, "")
-                Assert.Equal(If(BD.CaseSensitive, {"1", "3"}, {"1"}), Columna(PorNombre, "id"))
+                Assert.Equal(If(BD.CaseSensitive, {"1", "3"}, {"1"}), Db.Columna(PorNombre, "id"))
                 Dim PorId As cSelect_ = BD.Select_AllColumnsXId(Tabla, -1, "id", "2", Q.eTipoDato.ValInt, -1, CDebugItem.eTipoCodigo._Sin_Definir, "")
-                Assert.Equal({"Luis"}, Columna(PorId, "nombre"))
+                Assert.Equal({"Luis"}, Db.Columna(PorId, "nombre"))
             End Sub)
     End Sub
 
@@ -64,7 +55,7 @@ Public Class QueryGenTests
                 Dim G As Q = BD.NewQueryGenerator
                 G.Table = Tabla
                 G.AddColumna(New Q.cExpCol("nombre largo"))
-                Assert.Equal({"x"}, Columna(G.Build_And_Execute_Select, 0))
+                Assert.Equal({"x"}, Db.Columna(G.Build_And_Execute_Select, 0))
             End Sub)
     End Sub
 
@@ -123,7 +114,7 @@ Public Class QueryGenTests
                 G.OrderBy.Add(New Q.cExp("2"))
 
                 Dim Sel As cSelect_ = G.Build_And_Execute_Select
-                Assert.Equal({"1:2", "3:0", "3:2"}, Columna(Sel, 0).Zip(Columna(G.Build_And_Execute_Select, 1), Function(A, B) A & ":" & B))
+                Assert.Equal({"1:2", "3:0", "3:2"}, Db.Columna(Sel, 0).Zip(Db.Columna(G.Build_And_Execute_Select, 1), Function(A, B) A & ":" & B))
             End Sub)
     End Sub
 
@@ -154,7 +145,7 @@ Public Class QueryGenTests
                 Del.WhereCondition = New Q.cBooleanExp(New Q.cCond("id", Q.eTipoCond.IgualQue, Del.AddParam("id", 2, Q.eTipoDato.ValInt)))
                 Del.Build_And_Execute()
 
-                Assert.Equal({"UNO"}, Columna(New cSelect_(BD, "SELECT nombre FROM " & Tabla), 0))
+                Assert.Equal({"UNO"}, Db.Columna(New cSelect_(BD, "SELECT nombre FROM " & Tabla), 0))
             End Sub)
     End Sub
 
@@ -176,8 +167,37 @@ Public Class QueryGenTests
                     End Function
                 Conjunto({1, 2}).Build_And_Execute(BD)
                 Assert.ThrowsAny(Of Exception)(Sub() Conjunto({3, 1}).Build_And_Execute(BD))
-                Assert.Equal({"1", "2"}, Columna(New cSelect_(BD, "SELECT id FROM " & Tabla & " ORDER BY id"), 0))
+                Assert.Equal({"1", "2"}, Db.Columna(New cSelect_(BD, "SELECT id FROM " & Tabla & " ORDER BY id"), 0))
             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub QuerySetRunsAsOneScriptWithEachQuerysOwnValues()
+        Dim BD As cbasedatos = Db.AbrirPg()
+        Db.ConTabla(BD, "nombre VARCHAR(5), n INT",
+            Sub(Tabla)
+                Dim S As New cQuerySet
+                For Each Fila In {New Object() {"sA", 10}, New Object() {"sB", 20}}
+                    Dim G As Q = S.Add(BD.NewQueryGenerator)
+                    G.TipoOperacion = Q.eTipoOperacion.ToInsert_
+                    G.Table = Tabla
+                    G.AddValue(String.Empty, Fila(0), Q.eTipoDato.ValStr, "nombre")
+                    G.AddValue(String.Empty, Fila(1), Q.eTipoDato.ValInt, "n")
+                Next
+                Assert.True(S.Build_And_Execute_As_Script(BD))
+                Assert.Equal({"sA10", "sB20"}, Db.Columna(New cSelect_(BD, "SELECT nombre || n FROM " & Tabla & " ORDER BY n"), 0))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StringExpressionsGiveTheirTableAndAlias()
+        Dim Col As Q.cExpCol = Assert.IsType(Of Q.cExpCol)(Q._Str2Expresion("t.importe as total"))
+        Assert.Equal({"t", "importe", "total"}, {Col.Table, Col.Nombre, Col.AliasAs})
+        Dim Params As New List(Of Q.cParam) From {New Q.cParam("ID", 5)}
+        Dim Par As Q.cExpParameter = Assert.IsType(Of Q.cExpParameter)(Q._Str2Expresion("@id AS pid", Params, New List(Of Q.cParam2Insert)))
+        Assert.Same(Params(0), Par.Param)
+        Assert.Equal("pid", Par.AliasAs)
+        Assert.Equal("SUMA", Q._Str2Expresion("SUMA").Nombre)
     End Sub
 
     <Fact>
