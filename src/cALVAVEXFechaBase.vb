@@ -100,10 +100,11 @@
         Set(ByVal strFechaNueva As String)
             ' The exact format is tried only when a culture is given. Otherwise, or if it fails,
             ' IsDate/TryParse with the current culture is used, then numeric text via LongFecha. A
-            ' failed TryParseExact leaves m_Fecha at MinValue.
+            ' failed TryParseExact leaves m_Fecha at MinValue. A time alone keeps the date
+            ' 01/01/0001, as cALVAVEXHora's own values do, not today's.
             If aCultureinfo Is Nothing OrElse Not DateTime.TryParseExact(strFechaNueva, aformat, aCultureinfo, Globalization.DateTimeStyles.None, m_Fecha) Then
                 If IsDate(strFechaNueva) Then
-                    DateTime.TryParse(strFechaNueva, m_Fecha)
+                    DateTime.TryParse(strFechaNueva, Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.NoCurrentDateDefault, m_Fecha)
                 ElseIf IsNumeric(strFechaNueva) Then
                     Me.LongFecha = CType(Val(strFechaNueva), Int64)
                 End If
@@ -126,7 +127,7 @@
 
     Public Shared Function IsNothingOrNull(ByVal F As cALVAVEXFechaBase) As Boolean
         If F Is Nothing Then
-            Return False
+            Return True
         Else
             Return F.IsNothing
         End If

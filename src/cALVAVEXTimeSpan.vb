@@ -58,14 +58,16 @@ Imports System.Drawing.Imaging
     Public Sub Inicializa(Optional ByVal anios As Integer = 0, Optional ByVal Meses As Integer = 0, Optional ByVal dias As Integer = 0, Optional ByVal Horas As Integer = 0, Optional ByVal minutos As Integer = 0, Optional ByVal segundos As Integer = 0)
         ' Years and months are measured from the current date, so their length in ticks
         ' depends on when this runs; seconds count in the span but not in the text.
-        Dim lFecha As DateTime = DateTime.Now
+        ' Now is read once, so the span holds exactly the parts given.
+        Dim Desde As DateTime = DateTime.Now
+        Dim lFecha As DateTime = Desde
         lFecha = lFecha.AddYears(anios)
         lFecha = lFecha.AddMonths(Meses)
         lFecha = lFecha.AddDays(dias)
         lFecha = lFecha.AddHours(Horas)
         lFecha = lFecha.AddMinutes(minutos)
         lFecha = lFecha.AddSeconds(segundos)
-        m_TimeSpan = lFecha - DateTime.Now
+        m_TimeSpan = lFecha - Desde
         StrMin = minutos.ToString
         StrHou = Horas.ToString
         StrDay = dias.ToString

@@ -481,12 +481,14 @@ Public Class cTimeZoneInfo
         Dim dt As New DateTime(year, _date.Month, 1, _date.Hour, _date.Minute, _date.Second, _date.Milliseconds)
         Dim dow As DayOfWeek = CType(_date.DayOfWeek, DayOfWeek)
 
-        dt = dt.AddDays(CDbl(IIf((CInt(dt.DayOfWeek) < CInt(dow)), (CInt(dow) - CInt(dt.DayOfWeek)), (CInt(dow) + 7 - CInt(dt.DayOfWeek)))))
+        dt = dt.AddDays(CDbl(IIf((CInt(dt.DayOfWeek) <= CInt(dow)), (CInt(dow) - CInt(dt.DayOfWeek)), (CInt(dow) + 7 - CInt(dt.DayOfWeek)))))
 
         Dim i As Integer
         For i = 1 To _date.Day - 1
             dt = dt.AddDays(7)
         Next
+        ' Week 5 means the last one, which may be the fourth.
+        If dt.Month <> _date.Month Then dt = dt.AddDays(-7)
 
         Return dt
     End Function
@@ -514,8 +516,8 @@ Public Class cTimeZoneInfo
         ' strict, so the exact transition instants count as standard time.
         If DaylightDate < StandardDate Then
             IsDaylight = DaylightDate < _date And _date < StandardDate
-        Else
-            IsDaylight = DaylightDate > _date And _date > StandardDate
+        ElseIf DaylightDate > StandardDate Then
+            IsDaylight = DaylightDate < _date Or _date < StandardDate
         End If
 
         _date = _date.AddMinutes(IIf(IsDaylight, tzi.DaylightBias, tzi.StandardBias))
@@ -541,8 +543,8 @@ Public Class cTimeZoneInfo
 
         If DaylightDate < StandardDate Then
             IsDaylight = DaylightDate < _date And _date < StandardDate
-        Else
-            IsDaylight = DaylightDate > _date And _date > StandardDate
+        ElseIf DaylightDate > StandardDate Then
+            IsDaylight = DaylightDate < _date Or _date < StandardDate
         End If
         _date = _date.AddMinutes(-CInt(IIf(IsDaylight, tzi.DaylightBias, tzi.StandardBias)))
         Return _date

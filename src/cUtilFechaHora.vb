@@ -12,16 +12,11 @@ Public Class cUtilFechaHora
             Dim vdiaFecha As Integer = Dia(Fech)
             Dim vmesFecha As Integer = Mes(Fech)
             Dim vAnoFecha As String = CStr(Ano(Fech))
-            ' Builds day/month/year text and lets CDate parse it with the current culture. If the
-            ' day read back differs, the culture parsed month-first, so it retries as
-            ' month/day/year. For 20240305, "5/3/2024" read month-first gives day 3, so "3/5/2024"
-            ' is used.
-            Fecha2Date = CDate(CStr(vdiaFecha) + "/" + CStr(vmesFecha) + "/" + vAnoFecha)
-            If Day(Fecha2Date) <> vdiaFecha Then
-                Fecha2Date = CDate(CStr(vmesFecha) + "/" + CStr(vdiaFecha) + "/" + vAnoFecha)
-            End If
+            ' Built from its parts, so no culture reads the day as the month. A two-digit year
+            ' counts as CDate counts it: 240305 gives 5 Mar 2024.
+            Fecha2Date = New Date(Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(CInt(vAnoFecha)), vmesFecha, vdiaFecha)
         Catch ex As Exception
-            ' Any unparseable value, such as 0 (which gives "0/0/0"), returns Date.MinValue
+            ' Any value that is not a date, such as 0 (month and day 0), returns Date.MinValue
             ' instead of throwing.
             Fecha2Date = Date.MinValue
         End Try
@@ -367,7 +362,7 @@ Public Class cUtilFechaHora
             End If
 
             If Minutos = 1 Then
-                Minutos2FormatoBonito = Minutos2FormatoBonito & "1 minutos"
+                Minutos2FormatoBonito = Minutos2FormatoBonito & "1 minuto"
             ElseIf Minutos > 1 Then
                 Minutos2FormatoBonito = Minutos2FormatoBonito & CLng(Minutos).ToString("#00") & " minutos"
             End If
