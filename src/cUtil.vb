@@ -114,7 +114,8 @@ Public Class cUtilNumero
     End Function
 
     Public Shared Function Format2NumeroSQL(NumeroConFormato As String) As String
-        Return Format2Numero(NumeroConFormato).ToString
+        ' Written as SQL reads a number, with a dot for decimals, whatever the current culture.
+        Return Convert.ToString(Format2Numero(NumeroConFormato), Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Shared Function Numero2Formato(Numero As Object, Optional PonerCero As Boolean = False, Optional NumDecimales As Integer = 2) As Object

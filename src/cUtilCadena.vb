@@ -67,7 +67,8 @@ Imports System.Security.Cryptography
             Cadena = IdoCadena
         End If
 
-        If aParam Is Nothing Then Exit Function
+        ' With no parameters there is nothing to read in aParam(0).
+        If aParam Is Nothing OrElse aParam.Length = 0 Then Exit Function
 
         Dim i As Integer
 
@@ -85,7 +86,7 @@ Imports System.Security.Cryptography
         For i = 0 To UBound(par)
             S = par(i)
 
-            S = Reemplazar(par(i), "[Microsoft][ODBC SQL Server Driver][SQL Server]", "", True)
+            S = Reemplazar(S, "[Microsoft][ODBC SQL Server Driver][SQL Server]", "", True)
             Cadena = Reemplazar(Cadena, "%" & i & "%", S, True)
         Next
         Exit Function
@@ -227,7 +228,7 @@ Error1:
     Public Shared Function FillString(size As Integer, C As Char)
         Dim S As String = ""
 
-        For i As Integer = 0 To size
+        For i As Integer = 1 To size
             S &= C
         Next
 
@@ -327,7 +328,7 @@ Error1:
     End Function
     Public Shared Function NormalizarCadenaParaQuitarAcentos(Cadena As String) As String
         Dim sAntes, sDespues As String
-        sAntes = "áàäâéèëêíìïîóòöôúùüûÁÀÄâÉÈËÊÍÌÏÎÓÒÖÔÚÙÜÛ"
+        sAntes = "áàäâéèëêíìïîóòöôúùüûÁÀÄÂÉÈËÊÍÌÏÎÓÒÖÔÚÙÜÛ"
         sDespues = "aaaaeeeeiiiioooouuuuAAAAEEEEIIIIOOOOUUUU"
 
         For i As Integer = 0 To sAntes.Length - 1
@@ -470,7 +471,7 @@ Error1:
     Public Shared Function ListaSeparadaConComasContiene(Lista As String, cadena As String) As Boolean
         If IsNull(Lista) Then Return False
         If IsNull(cadena) Then Return False
-        Return ("," & Lista.Trim.ToLower & ",").Contains(cadena.Trim.ToLower)
+        Return ("," & Lista.Trim.ToLower & ",").Contains("," & cadena.Trim.ToLower & ",")
     End Function
 
     Public Shared Function RamdomString(Tam As Integer) As String
@@ -524,7 +525,7 @@ Error1:
     End Function
     Public Shared Function CuentaOcurrencias(Cadena As String, Ocurrencia As String)
         If Ocurrencia Is Nothing Or Cadena Is Nothing Then Return 0
-        Return Cadena.Split(Ocurrencia).Length - 1
+        Return Cadena.Split(New String() {Ocurrencia}, StringSplitOptions.None).Length - 1
     End Function
     Public Shared Function aPantalla(ByVal Dato) As String
         Dim aRetVal As String

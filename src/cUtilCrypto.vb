@@ -89,9 +89,8 @@ Public Class cUtilCrypto
         If Cadena Is Nothing Then
             Salida = ""
         Else
-            Cadena = FastDecrypt(Cadena, "ofusca")
-
-            ' The length must be a multiple of 5, or the result is "". Groups that are not numeric
+            ' The digits are read back into the FastEncrypt output, which is then decrypted. The
+            ' length must be a multiple of 5, or the result is "". Groups that are not numeric
             ' are skipped.
             If Cadena.Length Mod 5 > 0 Then
                 Return ""
@@ -103,6 +102,7 @@ Public Class cUtilCrypto
                         Salida = Salida & Convert.ToChar(CInt(Val(aux)))
                     End If
                 Next
+                Salida = FastDecrypt(Salida, "ofusca")
             End If
         End If
         DesOfusca = Salida

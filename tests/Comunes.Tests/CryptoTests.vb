@@ -22,6 +22,31 @@ Public Class CryptoTests
     End Sub
 
     <Fact>
+    Public Sub OfuscaIsDigitsThatDesOfuscaReads()
+        Dim Oculto As String = cUtilCrypto.Ofusca("Hola")
+        Assert.Matches("^(\d{5})+$", Oculto)
+        Assert.Equal("Hola", cUtilCrypto.DesOfusca(Oculto))
+        Assert.Equal("", cUtilCrypto.DesOfusca("1234"))
+        Assert.Equal("", cUtilCrypto.Ofusca(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub Sha256HashIsLowercaseHex()
+        Dim Hash As String = cUtilCrypto.sha256_hash("abc")
+        Assert.Matches("^[0-9a-f]+$", Hash)
+        Assert.Equal(Hash, cUtilCrypto.sha256_hash("abc"))
+        Assert.NotEqual(Hash, cUtilCrypto.sha256_hash("abd"))
+    End Sub
+
+    <Fact>
+    Public Sub EachOfuscatorLayerIsUndone()
+        Assert.Equal("%66%101%79%123", cOfuscator.OfDo1("Ab a"))
+        Assert.Equal("Ab a", cOfuscator.OfUnDo1(cOfuscator.OfDo1("Ab a")))
+        Assert.Equal("", cOfuscator.OfDo1(""))
+        Assert.Equal("texto", cOfuscator.OfUnDo2(cOfuscator.OfDo2("texto", "k"), "k"))
+    End Sub
+
+    <Fact>
     Public Sub OfDo3IsUndoneByOfUnDo3()
         Dim Oculto As String = cOfuscator.OfDo3("secreto 42", "clave")
         Assert.DoesNotContain("secreto", Oculto)
