@@ -797,18 +797,19 @@ Public Class cQueryGen
     Protected Overridable Function Expresion(ByVal aExp As cExpFuncion) As String
         Return aExp.Nombre
     End Function
-    ''' <summary>
-    ''' The standard SQL the dialects share for a function: COUNT(*), CASE with pairs of condition
-    ''' and value and an ELSE value when the count is odd, an operator between its operands (with
-    ''' OpConcat for OpCONCAT), and otherwise Funcion(p1, p2, ...). Operands that are conditions are
-    ''' rendered as conditions.
-    ''' </summary>
+
     ''' <summary>
     ''' The accented vowels and their plain letters, position by position, for TRANSLATEACCENTMARK.
     ''' </summary>
     Protected Const ACENTOS As String = "áàäâéèëêíìïîóòöôúùüûÁÀÄÂÉÈËÊÍÌÏÎÓÒÖÔÚÙÜÛ"
     Protected Const SINACENTOS As String = "aaaaeeeeiiiioooouuuuAAAAEEEEIIIIOOOOUUUU"
 
+    ''' <summary>
+    ''' The standard SQL the dialects share for a function: COUNT(*), CASE with pairs of condition
+    ''' and value and an ELSE value when the count is odd, an operator between its operands (with
+    ''' OpConcat for OpCONCAT), and otherwise Funcion(p1, p2, ...). Operands that are conditions are
+    ''' rendered as conditions.
+    ''' </summary>
     Protected Function ExpresionFuncionEstandar(ByVal aExp As cExpFuncion, ByVal P As List(Of String), ByVal OpConcat As String) As String
         Select Case aExp.Funcion
             Case cExpFuncion.FCOUNTX
@@ -829,6 +830,9 @@ Public Class cQueryGen
         End Select
     End Function
 
+    ''' <summary>
+    ''' A function's parameters as SQL text, for ExpresionFuncionEstandar and the dialects.
+    ''' </summary>
     Protected Function ParametrosComoTexto(ByVal aExp As cExpFuncion) As List(Of String)
         Dim P As New List(Of String)
         For Each E As cExp In aExp.ParametrosDeFuncion
