@@ -16,7 +16,7 @@ Public Class ArchivoTests
     <InlineData(enumtipoconexion.odbc)>
     Public Sub BufferGoesToTheColumnAndBack(ByVal Conexion As enumtipoconexion)
         Dim BD As cbasedatos = Db.AbrirCon(Conexion)
-        Db.ConTabla(BD, "id INT, archivo " & Db.AbrirPg().Declare_BINARY_Column,
+        Db.ConTabla(BD, "id INT, archivo " & New cBDPgSQL(New cConexionString(Db.CadenaPg())).Declare_BINARY_Column,
             Sub(Tabla)
                 BD.EjecutarComando("INSERT INTO " & Tabla & " (id) VALUES (1)")
                 Dim Datos() As Byte = {0, 1, 2, 255, 0}
