@@ -198,7 +198,10 @@ Public Class cBDOracle
   Public Overrides Sub BeginTransaction()
     ' Nested calls share one transaction, which is opened only by the outermost call. The counter
     ' records the depth.
-    If mTransaction Is Nothing Then mTransaction = mdbconnection.BeginTransaction
+    If mTransaction Is Nothing Then
+      mTransaction = mdbconnection.BeginTransaction
+      mTransactionRollbackPendiente = False
+    End If
     mTransactionCount += 1
   End Sub
 
@@ -206,11 +209,12 @@ Public Class cBDOracle
     Try
       If mTransaction Is Nothing Then Exit Sub
       ' The commit happens only when the counter drops to zero. Example: Begin, Begin, Commit
-      ' leaves the count at 1 with nothing committed. The second Commit commits.
+      ' leaves the count at 1 with nothing committed. The second Commit commits, or rolls back
+      ' if an inner call rolled back.
       mTransactionCount -= 1
       If mTransactionCount <= 0 Then
         'Estamos en la confirmacion final
-        mTransaction.Commit()
+        If mTransactionRollbackPendiente Then mTransaction.Rollback() Else mTransaction.Commit()
         mTransaction = Nothing
         mTransactionCount = 0
       End If
@@ -220,13 +224,15 @@ Public Class cBDOracle
   Public Overrides Sub rollbacktransaction()
     Try
       If mTransaction Is Nothing Then Exit Sub
-      ' As with commit, an inner rollback only decrements the counter. The database rollback runs
-      ' when the count reaches zero, and until then the work stays pending.
+      ' As with commit, an inner rollback only decrements the counter, and marks the work so that
+      ' the final commit rolls it back. The database rollback runs when the count reaches zero.
       mTransactionCount -= 1
       If mTransactionCount <= 0 Then
         mTransaction.Rollback()
         mTransaction = Nothing
         mTransactionCount = 0
+      Else
+        mTransactionRollbackPendiente = True
       End If
     Catch ex As Exception
     End Try
@@ -282,7 +288,7 @@ Public Class cBDOracle
     Dim sql As String = "SELECT UPPER(COLUMN_NAME) NAME, " & _
                         " CASE WHEN VIRTUAL_COLUMN='YES' THEN 1 ELSE 0 END ISCOMPUTED " & _
                         " FROM ALL_TAB_COLS " & _
-                        " WHERE UPPER(TABLE_NAME)=" & cUtilCadena.SQL(aTBLName, True, -1) & _
+                        " WHERE UPPER(TABLE_NAME)=" & cUtilCadena.SQL(aTBLName.ToUpper, True, -1) & _
                         " AND UPPER(COLUMN_NAME)<>'AGENDA'"
     Return New cSelect_(Me, sql)
   End Function

@@ -58,7 +58,7 @@ Public Class cBDSqlServer
 
 
     Public Overrides Function SchemaName() As String
-        Dim A = m_SchemaName
+        If m_SchemaName Is Nothing Then Me.pGetSchemaName()
         Return m_SchemaName
     End Function
 
@@ -287,8 +287,7 @@ Public Class cBDSqlServer
             If aParam Is DBNull.Value OrElse aParam Is Nothing Then
                 Sqlval &= Clave & " AS ?"
                 SqlPar &= Clave & "=NULL;"
-            End If
-            If TypeOf (aParam) Is DbParameter Then
+            ElseIf TypeOf (aParam) Is DbParameter Then
                 Dim p As DbParameter = aParam
                 Sqlval &= p.ParameterName & " AS " & TraceaParametro_GetDeclareType(p)
                 SqlPar &= p.ParameterName & "="
@@ -527,12 +526,12 @@ Public Class cBDSqlServer
 
     Public Overrides Function ObtenerTablas() As cSelect_
         Dim txtSql As String
-        txtSql = CFD_TABLASYVISTAS & "  WHERE TABLE_TYPE='TB' ORDER BY TABLE_NAME"
+        txtSql = CFD_TABLASYVISTAS & "  WHERE TABLE_TYPE='BASE TABLE' ORDER BY TABLE_NAME"
         Return New cSelect_(Me, txtSql)
     End Function
     Public Overrides Function ObtenerVistas() As cSelect_
         Dim txtSql As String
-        txtSql = CFD_TABLASYVISTAS & " WHERE TABLE_TYPE='VW' ORDER BY TABLE_NAME"
+        txtSql = CFD_TABLASYVISTAS & " WHERE TABLE_TYPE='VIEW' ORDER BY TABLE_NAME"
         Return New cSelect_(Me, txtSql)
     End Function
     Public Overrides Function ObtenerColumnasDeTabla(ByVal nbtabla As String) As cSelect_

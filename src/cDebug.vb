@@ -27,9 +27,9 @@ Option Explicit On
         Dim Key = dit.FHora.ToString("yyyyMMddHHmmssfff")
         dit.SQl = Cadena
         ' Items created in the same millisecond get a counter suffix so keys stay unique. The
-        ' first item keeps the bare key.
+        ' first item keeps the bare key; the suffix has a fixed width so that it sorts in order.
         If LastKey = Key Then
-            Key &= cont.ToString
+            Key &= cont.ToString("D10")
             cont += 1
         Else
             LastKey = Key

@@ -324,8 +324,8 @@ Public Class cQueryGen
 
 
     ''' <summary>
-    ''' Alias, table and sort order are stored on the inner column, not on the function object
-    ''' itself.
+    ''' Alias and sort order are stored on the function object itself, the table on the inner
+    ''' column.
     ''' </summary>
     Public Class cExpColToLower
         Inherits cExpFuncion
@@ -334,13 +334,14 @@ Public Class cQueryGen
         End Sub
 
         Sub New(ByVal aNombre As String, ByVal aAliasAs As String)
-            MyBase.New("LOWER", New cExpCol(aNombre, aAliasAs))
+            MyBase.New("LOWER", New cExpCol(aNombre), aAliasAs)
         End Sub
         Sub New(ByVal aNombre As String, ByVal aAliasAs As String, ByVal aTable As String)
-            MyBase.New("LOWER", New cExpCol(aNombre, aAliasAs, aTable))
+            MyBase.New("LOWER", New cExpCol(aNombre, String.Empty, aTable), aAliasAs)
         End Sub
         Sub New(ByVal aNombre As String, ByVal aAliasAs As String, ByVal aTable As String, aOrderBy As eTipoOrderBy)
-            MyBase.New("LOWER", New cExpCol(aNombre, aAliasAs, aTable, aOrderBy))
+            Me.New(aNombre, aAliasAs, aTable)
+            TipoOrden = aOrderBy
         End Sub
 
     End Class
@@ -717,7 +718,7 @@ Public Class cQueryGen
         Return String.Empty
     End Function
     Public Overridable Function GetTimeZoneName() As String
-        Return cUtilCadena.SQL(cTimeZoneInfo.LocalTimeZoneId(), True, -1)
+        Return cTimeZoneInfo.LocalTimeZoneId()
     End Function
     Public Overridable Function NewGUID() As String
         Return Guid.NewGuid.ToString
@@ -973,11 +974,11 @@ Public Class cQueryGen
                 If aCond.Condiciones.Count > 0 Then
                     S += " NOT (" + AddBooleanExpresion(aCond.Condiciones(0)) + ") "
                 End If
-            ' With NoAplica and at most one entry, that entry goes straight to AddCondition, so it
-            ' must be a cCond. A nested cBooleanExp in this position does not convert.
+            ' With NoAplica and at most one entry, that entry is rendered alone, as a condition
+            ' or as a nested group.
             Case Else
                 If aCond.Condiciones.Count > 0 Then
-                    S = " (" + AddCondition(aCond.Condiciones(0)) + ") "
+                    S = " (" + AddBooleanExpresion(aCond.Condiciones(0)) + ") "
                 End If
         End Select
         Return S
@@ -1041,11 +1042,14 @@ Public Class cQueryGen
     End Function
     ''' <summary>
     ''' The union part is rendered by its own generator but writes its parameters into the shared
-    ''' cSelect_.
+    ''' cSelect_. Its unnamed parameters are numbered on from this query's, so no automatic name
+    ''' repeats.
     ''' </summary>
     Public Overridable Function Build_UNION(ByVal aQ As cQueryGen, ByRef aBuild_SQL As cSelect_) As String
         Dim S As String
+        aQ.ParameterCont = Me.ParameterCont
         S = aQ.pStrBuild_SQL_(aBuild_SQL)
+        Me.ParameterCont = aQ.ParameterCont
         Return S
     End Function
     Public Overridable Function Build_SQL() As cSelect_
@@ -1419,11 +1423,12 @@ Public Class cQueryGen
     End Function
 
     ''' <summary>
-    ''' Returns the Integer from MiDb.EjecutarComando, which receives the generator itself.
+    ''' Returns the Integer from MiDb.EjecutarComando, which runs the statement of Build_Delete.
     ''' </summary>
     Public Overridable Function Build_And_Execute_Delete() As Integer
         Try
-            Return MiDb.EjecutarComando(Me)
+            Dim Sel As cSelect_ = Build_Delete()
+            Return MiDb.EjecutarComando(Sel.Query, Me.TimeOut, False, Me.DbgTipo, Me.DbgInfo, Sel.Paramters)
         Catch ex As Exception
             Throw ex
         End Try

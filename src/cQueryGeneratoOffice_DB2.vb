@@ -12,7 +12,7 @@ Public Class cQueryGeneratordb2
     Protected Overrides Function pNow() As String
         ' DB2 requires a FROM clause; sysibm.sysdummy1 has exactly one row, so one value comes
         ' back.
-        Return "SELECT current date FROM sysibm.sysdummy1;"
+        Return "SELECT current timestamp FROM sysibm.sysdummy1;"
     End Function
 
 #End Region

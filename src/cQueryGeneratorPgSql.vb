@@ -18,12 +18,55 @@ Public Class cQueryGeneratorPgSql
 #Region "****************dialecto"
 
     ''' <summary>
+    ''' The parameters in the order their "?" are written by the last build, union parts included.
+    ''' </summary>
+    Private pEnOrden As New List(Of cParam)
+
+    ''' <summary>
     ''' cBDPgSQL binds the bare name, which Npgsql finds as "@name" in the text. ODBC binds in order
     ''' and marks every parameter with "?".
     ''' </summary>
     Protected Overrides Function Expresion(ByVal aPar As cParam) As String
         If TypeOf aPar Is cParam2Insert_Expr Then Return MyBase.Expresion(aPar)
-        Return If(MiDb.TipoConexion = enumtipoconexion.odbc, "?", "@" & aPar.Nombre)
+        If MiDb.TipoConexion <> enumtipoconexion.odbc Then Return "@" & aPar.Nombre
+        pEnOrden.Add(aPar)
+        Return "?"
+    End Function
+
+    ''' <summary>
+    ''' Binds the parameters of Sel in the order their "?" were written; the rest keep their order
+    ''' after them.
+    ''' </summary>
+    Private Function EnOrden(ByVal Sel As cSelect_) As cSelect_
+        Dim Antes As New List(Of DictionaryEntry)
+        For Each E As DictionaryEntry In Sel.Paramters
+            Antes.Add(E)
+        Next
+        Sel.Paramters.Clear()
+        For Each P As cParam In pEnOrden
+            Dim E As DictionaryEntry = Antes.Find(Function(A) CStr(A.Key) = P.Nombre)
+            If E.Key IsNot Nothing AndAlso Not Sel.Paramters.Contains(E.Key) Then Sel.Paramters.Add(E.Key, E.Value)
+        Next
+        For Each E As DictionaryEntry In Antes
+            If Not Sel.Paramters.Contains(E.Key) Then Sel.Paramters.Add(E.Key, E.Value)
+        Next
+        Return Sel
+    End Function
+
+    Public Overrides Function Build_UNION(ByVal aQ As cQueryGen, ByRef aBuild_SQL As cSelect_) As String
+        Dim S As String = MyBase.Build_UNION(aQ, aBuild_SQL)
+        If TypeOf aQ Is cQueryGeneratorPgSql Then pEnOrden.AddRange(DirectCast(aQ, cQueryGeneratorPgSql).pEnOrden)
+        Return S
+    End Function
+
+    Public Overrides Function Build_Update() As cSelect_
+        pEnOrden.Clear()
+        Return EnOrden(MyBase.Build_Update())
+    End Function
+
+    Public Overrides Function Build_Delete() As cSelect_
+        pEnOrden.Clear()
+        Return EnOrden(MyBase.Build_Delete())
     End Function
 
     ''' <summary>
@@ -34,7 +77,9 @@ Public Class cQueryGeneratorPgSql
     End Function
 
     Public Overrides Function pStrBuild_SQL_(ByRef Build_SQL As cSelect_) As String
+        pEnOrden.Clear()
         Dim SQL As String = MyBase.pStrBuild_SQL_(Build_SQL)
+        EnOrden(Build_SQL)
         If Me.Top > 0 Then SQL &= " LIMIT " & Me.Top.ToString
         Return SQL
     End Function

@@ -158,8 +158,9 @@ Public Class cSelectPaginacionManual_
             If Me.m_DataTable Is Nothing Then Me.m_indice = 0
 
             If Me.m_PageSize > 0 Then
+                ' A page past the end lands on the last page.
+                If Value > Me.pIndicePaginas.Count Then Value = Me.pIndicePaginas.Count
                 If Value <= 0 Then Me.m_indice = 1 : Exit Property
-                If Value > Me.pIndicePaginas.Count Then Me.m_indice = Me.pIndicePaginas.Count : Exit Property
 
                 ' Pages are 1-based and the list is 0-based.
                 Me.m_indice = CType(Me.pIndicePaginas.Item(Value - 1), Integer)

@@ -71,9 +71,10 @@ Imports _UtilCr
 			If m_parameters Is Nothing Then
 				Return String.Empty
 			ElseIf (m_parameters.Contains(Nombre)) Then
-				' Entries read here must be DbParameter objects, but AddParam stores whatever
-				' object it receives.
-				Return CType(m_parameters(Nombre), DbParameter).Value
+				' AddParam and cQueryGen store plain values, given as they are; a DbParameter gives
+				' its Value.
+				If TypeOf m_parameters(Nombre) Is DbParameter Then Return CType(m_parameters(Nombre), DbParameter).Value
+				Return m_parameters(Nombre)
 			Else
 				Return String.Empty
 			End If
@@ -470,7 +471,7 @@ Public Overridable Property AbsolutePage() As Integer
 		' Values of 0 or below go to the first row, or to 0 when no table is loaded.
 		If value <= 0 Then
 			m_indice = IIf(m_DataTable Is Nothing, 0, 1)
-		ElseIf value > Count Then
+		ElseIf value > PageCount Then
 			m_indice = Count
 		ElseIf m_PageSize > 0 Then
 			' Moves to the first row of the page, e.g. PageSize 10 and page 3 give row 21.

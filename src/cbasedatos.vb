@@ -154,7 +154,7 @@ Public Class cbasedatos
             If (mdbconnection Is Nothing) Then Return String.Empty Else Return mdbconnection.ConnectionString
         End Get
         Set(ByVal value As String)
-            m_cadenaconexion = New cConexionString(value)
+            m_cadenaconexion = New cConexionString(value, eEstilocadenadeconexion.plan, m_cadenaconexion.TipoConnexion, m_cadenaconexion.TipoBD)
             If Not (mdbconnection Is Nothing) Then
                 ' ADO.NET does not allow ConnectionString to change on an open connection, so set
                 ' this while the connection is closed.

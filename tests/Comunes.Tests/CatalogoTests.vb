@@ -77,6 +77,7 @@ Public Class CatalogoTests
         Assert.Equal("comunes", BD.BDName)
         Assert.True(Guid.TryParse(BD.NewGUID, Nothing))
         Assert.Equal(Date.Now.Year, BD.Now.Year)
+        Assert.Equal(cTimeZoneInfo.LocalTimeZoneId, BD.TimeZoneName)
         If Conexion = enumtipoconexion.PostgreSQL Then
             Assert.Matches("^\d+\.\d+", BD.version)
             Assert.StartsWith("PostgreSQL ", BD.versionFull)
@@ -84,6 +85,22 @@ Public Class CatalogoTests
             Assert.Equal("public", BD.SchemaName)
         End If
         BD.Cerrar()
+    End Sub
+
+    <Fact>
+    Public Sub SqlServerAndOracleCatalogueQueriesAsTraced()
+        ' Neither server is here: each query is read from the trace of its failed run.
+        Dim Trazas As New cDebugBd(10)
+        Dim Sql As New cBDSqlServer(New cConexionString("Server=x")) With {.debug = Trazas}
+        Dim Ora As New cBDOracle(New cConexionString("x", eEstilocadenadeconexion.dotnet, enumtipoconexion.oracle, enumtipoBaseDeDatos.oracle)) With {.debug = Trazas}
+        Dim Traza = Function(Llamada As Action) As String
+                        Record.Exception(Llamada)
+                        Return Trazas.Extract.SQl
+                    End Function
+        Assert.Contains("WHERE TABLE_TYPE='BASE TABLE'", Traza(Sub() Sql.ObtenerTablas()))
+        Assert.Contains("WHERE TABLE_TYPE='VIEW'", Traza(Sub() Sql.ObtenerVistas()))
+        Assert.Equal("SELECT SCHEMA_NAME()", Traza(Sub() Sql.SchemaName()))
+        Assert.Contains("UPPER(TABLE_NAME)='CLIENTES'", Traza(Sub() Ora.SPECIAL_ListaColumnasParaSQL_cPRoceso("clientes")))
     End Sub
 
 End Class

@@ -124,6 +124,19 @@ Public Class ComandoTests
                 BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (2)")
                 BD.rollbacktransaction()
                 Assert.Equal(1, Cuenta(Otra, Tabla))
+
+                ' An inner rollback makes the last commit roll back; the next transaction commits.
+                BD.BeginTransaction()
+                BD.BeginTransaction()
+                BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (13)")
+                BD.rollbacktransaction()
+                BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (14)")
+                BD.CommitTransaction()
+                Assert.Equal(1, Cuenta(Otra, Tabla))
+                BD.BeginTransaction()
+                BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (15)")
+                BD.CommitTransaction()
+                Assert.Equal(2, Cuenta(Otra, Tabla))
             End Sub)
         Otra.Cerrar()
     End Sub

@@ -39,6 +39,9 @@ Public Class ConexionTests
         Assert.True(BD.ReAbrir())
         Assert.Equal(1, CInt(New cSelect_(BD, "SELECT 1").Campo(0)))
         BD.Cerrar()
+        BD.StrConnectionString = Db.CadenaPg()
+        Assert.Equal(enumtipoconexion.PostgreSQL, BD.TipoConexion)
+        Assert.IsType(Of cQueryGeneratorPgSql)(BD.NewQueryGenerator)
     End Sub
 
     <Fact>

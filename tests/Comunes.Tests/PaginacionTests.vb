@@ -12,6 +12,9 @@ Public Class PaginacionTests
         Assert.Equal(3, Todas.PageCount)
         Todas.AbsolutePage = 3
         Assert.Equal(4, CInt(Todas.Campo("id")))
+        Todas.AbsolutePage = 9
+        Assert.Equal(3, Todas.AbsolutePage)
+        Assert.Equal(4, CInt(Todas.Campo("id")))
 
         Dim Distintas As New cSelectPaginacionManual_(BD, Sql, True, "id")
         Distintas.PageSize = 2
@@ -20,6 +23,13 @@ Public Class PaginacionTests
         Distintas.AbsolutePage = 2
         Assert.Equal(3, CInt(Distintas.Campo("id")))
         Assert.Equal(2, Distintas.AbsolutePage)
+
+        ' A page past the end lands on the last page.
+        Dim Sel As New cSelect_(BD, "SELECT id FROM generate_series(1, 25) AS id ORDER BY id")
+        Sel.PageSize = 10
+        Sel.AbsolutePage = 4
+        Assert.False(Sel.EOF)
+        Assert.Equal(3, Sel.AbsolutePage)
         BD.Cerrar()
     End Sub
 

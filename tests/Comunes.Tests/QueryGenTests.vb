@@ -84,6 +84,16 @@ Public Class QueryGenTests
                 Sel = Totales.Build_And_Execute_Select
                 Assert.Equal(3, CInt(Sel.Campo("n")))
                 Assert.Equal(10D, CDec(Sel.Campo("mayor")))
+
+                ' LOWER takes the alias and the order, its column the table; one OR group alone
+                ' is the whole condition.
+                Dim Minus As Q = BD.NewQueryGenerator
+                Minus.Table = Tabla
+                Minus.AddColumna(New Q.cExpColToLower("nombre", "minus", Tabla))
+                Minus.OrderBy.Add(New Q.cExpColToLower("nombre", "", Tabla, Q.eTipoOrderBy.DESC))
+                Minus.WhereCondition = New Q.cBooleanExp
+                Minus.WhereCondition.AddCond(New Q.cBooleanExp({New Q.cCond("id", Q.eTipoCond.IgualQue, "1"), New Q.cCond("id", Q.eTipoCond.IgualQue, "2")}, Q.eBooleanCond.BoolOr))
+                Assert.Equal({"luis", "ana"}, Db.Columna(Minus.Build_And_Execute_Select, "minus"))
             End Sub)
     End Sub
 
@@ -149,6 +159,47 @@ Public Class QueryGenTests
             End Sub)
     End Sub
 
+    <Theory>
+    <InlineData(enumtipoconexion.PostgreSQL)>
+    <InlineData(enumtipoconexion.odbc)>
+    Public Sub ParametersBindToTheirPlaceInTheText(ByVal Conexion As enumtipoconexion)
+        Dim BD As cbasedatos = Db.AbrirCon(Conexion)
+        ConDatos(BD,
+            Sub(Tabla)
+                Dim Parte = Function(Cond As Q.eTipoCond, Valor As Object, Nombre As String) As Q
+                                Dim G As Q = BD.NewQueryGenerator
+                                G.Table = Tabla
+                                G.AddColumna("id")
+                                G.WhereCondition = New Q.cBooleanExp(New Q.cCond("id", Cond, G.AddParam(Nombre, Valor, Q.eTipoDato.ValInt)))
+                                Return G
+                            End Function
+                ' Unnamed parameters of a union part do not take the outer query's names.
+                Dim U As Q = Parte(Q.eTipoCond.IgualQue, 2, String.Empty)
+                U.Unions.Add(Parte(Q.eTipoCond.IgualQue, 3, String.Empty))
+                U.OrderBy.Add(New Q.cExp("1"))
+                Assert.Equal({"2", "3"}, Db.Columna(U.Build_And_Execute_Select, 0))
+                ' Over ODBC each "?" takes the value written in its place.
+                Dim Nombrados As Q = Parte(Q.eTipoCond.IgualQue, 1, "a")
+                Nombrados.Unions.Add(Parte(Q.eTipoCond.IgualQue, 3, "b"))
+                Nombrados.Unions.Add(Parte(Q.eTipoCond.MenorQue, 2, "c"))
+                Assert.Equal({"1", "3"}, Db.Columna(Nombrados.Build_And_Execute_Select, 0).OrderBy(Function(S) S))
+
+                Dim Rango = Function(G As Q) As Q
+                                G.Table = Tabla
+                                Dim Hasta As Q.cParam = G.AddParam("hasta", 2, Q.eTipoDato.ValInt)
+                                G.WhereCondition = New Q.cBooleanExp({New Q.cCond("id", Q.eTipoCond.MayorOIgualQue, G.AddParam("desde", 1, Q.eTipoDato.ValInt)), New Q.cCond("id", Q.eTipoCond.MenorOIgualQue, Hasta)})
+                                Return G
+                            End Function
+                Dim Upd As Q = Rango(BD.NewQueryGenerator)
+                Upd.AddValue("nom", "x", Q.eTipoDato.ValStr, "nombre")
+                Upd.Build_And_Execute_Update()
+                Assert.Equal({"x", "x", "ana"}, Db.Columna(New cSelect_(BD, "SELECT nombre FROM " & Tabla & " ORDER BY id"), 0))
+                ' A delete runs whatever operation the generator was left at.
+                Assert.Equal(2, Rango(BD.NewQueryGenerator).Build_And_Execute_Delete())
+                Assert.Equal({"3"}, Db.Columna(New cSelect_(BD, "SELECT id FROM " & Tabla), 0))
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub QuerySetInATransactionKeepsAllOrNothing()
         Dim BD As cbasedatos = Db.AbrirPg()
@@ -209,6 +260,12 @@ Public Class QueryGenTests
         Assert.Equal("SELECT NOW();", Traza.SQl)
         Assert.Equal("", Traza.Err)
         BD.Cerrar()
+
+        Dim Db2 As cbasedatos = cbasedatos.GetApropiateBDObject(New cConexionString("x", ".net", "odbc", "db2"))
+        Db2.debug = New cDebugBd(10)
+        Db2.lanzarexcepciones = False
+        Db2.Now()
+        Assert.Equal("SELECT current timestamp FROM sysibm.sysdummy1;", Db2.debug.Extract.SQl)
     End Sub
 
     <Fact>
@@ -226,6 +283,7 @@ Public Class QueryGenTests
         Dim Sql As cSelect_ = Texto(New cBDSqlServer(New cConexionString("Server=x")))
         Assert.Equal("SELECT TOP 2 [Fecha Alta] ,ISNULL(importe, 0) imp ,(a + b) FROM Pedidos WHERE (id = @id)", Normaliza(Sql.Query))
         Assert.Equal(7L, Sql.Paramters("id"))
+        Assert.Equal(7L, Sql.GetParamValue("id"))
         Dim Ora As cSelect_ = Texto(New cBDOracle(New cConexionString("x", eEstilocadenadeconexion.dotnet, enumtipoconexion.oracle, enumtipoBaseDeDatos.oracle)))
         Assert.Equal("SELECT ""Fecha Alta"" ,NVL(importe, 0) imp ,(a || b) FROM Pedidos WHERE (id = :id) FETCH FIRST 2 ROWS ONLY", Normaliza(Ora.Query))
     End Sub

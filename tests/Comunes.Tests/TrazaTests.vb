@@ -34,6 +34,20 @@ Public Class TrazaTests
         BD.EjecutarComando("SELECT 4")
         Assert.Null(BD.debug.Extract)
         BD.Cerrar()
+
+        ' Many items in one millisecond come out in the order they were added.
+        Dim Muchos As New cDebugBd(1000)
+        For I As Integer = 0 To 299
+            Muchos.Add(I.ToString, Tipo._Sin_Definir, "")
+        Next
+        For I As Integer = 0 To 299
+            Assert.Equal(I.ToString, Muchos.Extract.SQl)
+        Next
+
+        ' SQL Server's trace of a NULL parameter, read from its failed run.
+        Dim Sql As New cBDSqlServer(New cConexionString("Server=x")) With {.debug = New cDebugBd(10), .lanzarexcepciones = False}
+        Sql.AbrirSelect("SELECT @a", -1, False, Tipo._Sin_Definir, "", Db.Parametros("a", Nothing))
+        Assert.Equal(" DECLARE @a AS ?" & vbCrLf & " SET @a=NULL;", Sql.debug.Extract.AdicionaInfo2Debug.TrimEnd)
     End Sub
 
     <Fact>
