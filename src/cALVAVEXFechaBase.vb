@@ -63,8 +63,9 @@
     End Function
 
     ''' <summary>
-    ''' The setter picks the parser by digit count: 3-4 as a time, 6-8 as a date, 12 as date with
-    ''' hour and minute, 14 with seconds. Other lengths leave it empty. 20240115 has 8 digits.
+    ''' The setter picks the parser by digit count: 1-4 as a time (HHmm, as Time2Hora writes it, so
+    ''' 45 is 00:45), 6-8 as a date, 12 as date with hour and minute, 14 with seconds. Other lengths
+    ''' leave it empty. 20240115 has 8 digits.
     ''' </summary>
     Public Property LongFecha() As Long
         Get
@@ -73,7 +74,7 @@
         Set(ByVal Fecha As Long)
 
             Select Case (Fecha.ToString.Length)
-                Case 3, 4
+                Case 1, 2, 3, 4
                     m_Fecha = cUtilFechaHora.Hora2Time(Fecha)
                 Case 6
                     m_Fecha = cUtilFechaHora.Fecha2Date(Fecha)

@@ -514,11 +514,12 @@ Public Class cTimeZoneInfo
 
         ' When daylight time starts later in the year than standard time, the daylight period
         ' wraps across the new year, so it is the span outside the two dates. Both comparisons are
-        ' strict, so the exact transition instants count as standard time.
+        ' strict, so the exact transition instants count as standard time. The transition dates
+        ' are local wall-clock times, so the local time given is compared with them.
         If DaylightDate < StandardDate Then
-            IsDaylight = DaylightDate < _date And _date < StandardDate
+            IsDaylight = DaylightDate < aTimeZoneDate And aTimeZoneDate < StandardDate
         ElseIf DaylightDate > StandardDate Then
-            IsDaylight = DaylightDate < _date Or _date < StandardDate
+            IsDaylight = DaylightDate < aTimeZoneDate Or aTimeZoneDate < StandardDate
         End If
 
         _date = _date.AddMinutes(IIf(IsDaylight, tzi.DaylightBias, tzi.StandardBias))
@@ -541,11 +542,13 @@ Public Class cTimeZoneInfo
         Dim DaylightDate As DateTime = GetEstimateDate(utc.Year, tzi.DaylightDate)
         Dim StandardDate As DateTime = GetEstimateDate(utc.Year, tzi.StandardDate)
         Dim IsDaylight As Boolean
+        ' StandardDate is written in daylight time, so it is compared with _date in daylight time.
+        Dim _dateDaylight As DateTime = _date.AddMinutes(-tzi.DaylightBias)
 
         If DaylightDate < StandardDate Then
-            IsDaylight = DaylightDate < _date And _date < StandardDate
+            IsDaylight = DaylightDate < _date And _dateDaylight < StandardDate
         ElseIf DaylightDate > StandardDate Then
-            IsDaylight = DaylightDate < _date Or _date < StandardDate
+            IsDaylight = DaylightDate < _date Or _dateDaylight < StandardDate
         End If
         _date = _date.AddMinutes(-CInt(IIf(IsDaylight, tzi.DaylightBias, tzi.StandardBias)))
         Return _date

@@ -408,7 +408,7 @@ Public Class cUtilCulture
         If Zones.ContainsKey(cdZone.ToUpper().Trim()) Then cdZone = Zones(cdZone)
         ' The result has the form "[%¬<language>%]-[%¬<zone>%]". For "div-mv" the language half is
         ' "[%¬div%]".
-        Return "[%¬" + cdLang + "%]-[%¬" + cdZone + "%]"
+        Return cUtilCadena.SubcadenaParaTraducir(cdLang) & "-" & cUtilCadena.SubcadenaParaTraducir(cdZone)
     End Function
 
 End Class

@@ -397,8 +397,8 @@ Public Class cUtilFechaHora
     End Function
 
     Public Shared Function Ahora2FechaHora() As String
-        ' Returns only the yyyymmdd date of Now, as text.
-        Return Date2Fecha(Now())
+        ' Returns Now as yyyyMMddHHmm text.
+        Return DateTime2FechaHora(Now())
     End Function
 
     Public Shared Function DateTime2FechaHora(ByVal FechHr As DateTime) As String

@@ -42,6 +42,10 @@ Public Class FechaTests
         Assert.Equal("09:30", Hora.ToString)
         Assert.False(Hora.IsCeroCero)
         Assert.Equal("", New cALVAVEXHora().ToString)
+        ' Time2Hora writes the first hour past midnight with one or two digits.
+        Assert.Equal("00:45", New cALVAVEXHora(CLng(cUtilFechaHora.Time2Hora(New Date(1, 1, 1, 0, 45, 0)))).ToString)
+        Assert.Equal(45, New cALVAVEXHora("0045").Minuto)
+        Assert.True(New cALVAVEXHora(0L).IsCeroCero)
     End Sub
 
     <Fact>
@@ -97,6 +101,8 @@ Public Class FechaTests
         Assert.Equal("125", cUtilFechaHora.Formato2Minutos("2:05"))
         Assert.Equal("1 dia 1 hora 1 minuto", cUtilFechaHora.Minutos2FormatoBonito(1501))
         Assert.Equal("02 dias 03 minutos", cUtilFechaHora.Minutos2FormatoBonito(2883))
+        Dim Antes As String = cUtilFechaHora.DateTime2FechaHora(Date.Now)
+        Assert.Contains(cUtilFechaHora.Ahora2FechaHora, {Antes, cUtilFechaHora.DateTime2FechaHora(Date.Now)})
     End Sub
 
     <Fact>
@@ -106,9 +112,8 @@ Public Class FechaTests
         Assert.Equal("¬Colombia", cUtilCulture.GetZoneNameXCode("es-CO"))
         Assert.Equal("", cUtilCulture.GetZoneNameXCode("xx-ZZ"))
         Assert.Equal("¬Inglés", cUtilCulture.GetLanguajeNameXCode("EN-us"))
-        Dim Nombre As String = cUtilCulture.GetCultureNameXCode("es-es")
-        Assert.Contains("Español%]-[%", Nombre)
-        Assert.EndsWith("España%]", Nombre)
+        Assert.Equal("[%¬Español%]-[%¬España%]", cUtilCulture.GetCultureNameXCode("es-es"))
+        Assert.Equal("[%¬div%]-[%¬Maldivas%]", cUtilCulture.GetCultureNameXCode("div-mv"))
         Assert.Equal("", cUtilCulture.GetCultureNameXCode("es-xx"))
     End Sub
 

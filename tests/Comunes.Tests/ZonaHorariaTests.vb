@@ -24,6 +24,28 @@ Public Class ZonaHorariaTests
         Assert.Equal(Mediodia, Z.ConvertUTCToTimeZoneDate(Utc))
     End Sub
 
+    ''' <summary>
+    ''' Every half hour of 2024, on the days the clocks change too, converts as the machine's own
+    ''' zones convert it; ambiguous and skipped local times aside, and the instant daylight time
+    ''' starts stays standard time.
+    ''' </summary>
+    <Theory>
+    <InlineData("Romance Standard Time", "Europe/Madrid")>
+    <InlineData("AUS Eastern Standard Time", "Australia/Sydney")>
+    Public Sub EveryHalfHourOfAYearConvertsAsTheSystemDoes(ByVal Id As String, ByVal Sistema As String)
+        Dim Z As cTimeZoneInfo = Zona(Id)
+        Dim Tz As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById(Sistema)
+        For Media As Integer = 0 To 366 * 48 - 1
+            Dim Momento As Date = New Date(2024, 1, 1).AddMinutes(30 * Media)
+            If Not Tz.IsAmbiguousTime(Momento) AndAlso Not Tz.IsInvalidTime(Momento) Then
+                Assert.True(TimeZoneInfo.ConvertTimeToUtc(Momento, Tz) = Z.ConvertTimeZoneDateToUTC(Momento), "local " & Momento.ToString("s"))
+            End If
+            If Not Tz.IsInvalidTime(TimeZoneInfo.ConvertTimeFromUtc(Momento, Tz).AddTicks(-1)) Then
+                Assert.True(TimeZoneInfo.ConvertTimeFromUtc(Momento, Tz) = Z.ConvertUTCToTimeZoneDate(Momento), "UTC " & Momento.ToString("s"))
+            End If
+        Next
+    End Sub
+
     <Fact>
     Public Sub TransitionRulesFindTheirSunday()
         Dim Z As cTimeZoneInfo = Zona("Romance Standard Time")
