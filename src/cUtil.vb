@@ -26,7 +26,7 @@ Public Class cUtilFuente
             FontFamily = sTmp(0)
         End If
         If sTmp.Length > 1 Then
-            Fontsize = Val(sTmp(1)).ToString
+            Fontsize = Val(sTmp(1)).ToString(CultureInfo.InvariantCulture)
         End If
         If sTmp.Length > 2 Then
             FontBold = IIf(sTmp(2) = "1", True, False)
@@ -146,7 +146,7 @@ Public Class cUtilNumero
             If Not (Numero Is Nothing) And Not (Numero Is DBNull.Value) Then
                 i = InStr(1, Numero, ",")
                 If i <> 0 Then
-                    length = Len(Numero) - i
+                    length = Len(CStr(Numero)) - i
                     ' Longitud de los decimales
                     If length > NumDecimales Then
                         sForm = sForm & "." & cUtilCadena.FillString(NumDecimales, "0"c)
@@ -275,8 +275,8 @@ End Class
 Public Class cUtilObject
     ''' <summary>
     ''' Nothing and DBNull give False, and numbers give True when non-zero. Among non-numeric
-    ''' strings only "0" and "no" are False, so any other text, including "", is True. Other types
-    ''' go through CBool, which may throw.
+    ''' strings only "0", "false" and "no" are False, so any other text, including "", is True.
+    ''' Other types go through CBool, which may throw.
     ''' </summary>
     Public Shared Function Obj2Boolean(ObjValor As Object) As Boolean
         If ObjValor Is DBNull.Value Or ObjValor Is Nothing Then
@@ -285,7 +285,7 @@ Public Class cUtilObject
             Return IIf(Val(ObjValor) = 0, False, True)
         ElseIf TypeOf ObjValor Is String Then
             Dim cad As String = ObjValor.ToString.Trim.ToLower
-            If cad = "0" Or cad = "0" Or cad = "no" Then Return False Else Return True
+            If cad = "0" Or cad = "false" Or cad = "no" Then Return False Else Return True
         ElseIf CBool(ObjValor) Then
             Return CBool(ObjValor)
         Else

@@ -168,7 +168,7 @@ Error1:
                         Exit Do
                     End If
                     i += 1
-                Loop While i <> Len(Cadena)
+                Loop While i <= Len(Cadena)
 
             End If
 

@@ -110,7 +110,7 @@ Public Class cUtilCrypto
 
     Public Shared Function sha256_hash(ByVal Cadena As String)
         Dim sb As StringBuilder = New StringBuilder()
-        Using hasher As SHA512 = SHA512.Create()
+        Using hasher As SHA256 = SHA256.Create()
             Dim enc As Encoding = Encoding.UTF8
             Dim result As Byte() = hasher.ComputeHash(enc.GetBytes(Cadena))
 

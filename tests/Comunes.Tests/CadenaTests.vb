@@ -28,6 +28,8 @@ Public Class CadenaTests
         Assert.Equal("a/b/", Antes)
         Assert.Equal("a", cUtilCadena.CortarPor("a/b/c", "/", False, Antes))
         Assert.Equal("/b/c", Antes)
+        Assert.Equal("clave", cUtilCadena.CortarPor("clave=", "=", False, Antes))
+        Assert.Equal("=", Antes)
         Assert.Equal({"a", "b", "c"}, cUtilCadena.Split("a;b;c", ";"))
         Dim Pares As SortedList = cUtilCadena.DobleSplit("Color=rojo; Ancho = 10=px ;;", ";", "=")
         Assert.Equal({"ancho", "color"}, Pares.Keys.Cast(Of String))

@@ -32,10 +32,7 @@ Public Class CryptoTests
 
     <Fact>
     Public Sub Sha256HashIsLowercaseHex()
-        Dim Hash As String = cUtilCrypto.sha256_hash("abc")
-        Assert.Matches("^[0-9a-f]+$", Hash)
-        Assert.Equal(Hash, cUtilCrypto.sha256_hash("abc"))
-        Assert.NotEqual(Hash, cUtilCrypto.sha256_hash("abd"))
+        Assert.Equal("b221d9dbb083a7f33428d7c2a3c3198ae925614d70210e28716ccaa7cd4ddb79", cUtilCrypto.sha256_hash("hola"))
     End Sub
 
     <Fact>

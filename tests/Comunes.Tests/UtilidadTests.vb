@@ -16,6 +16,8 @@ Public Class UtilidadTests
             Assert.Equal("", cUtilNumero.Numero2Formato(0))
             Assert.Equal("0,00", cUtilNumero.Numero2Formato(0, True))
             Assert.Equal("1.234,50", cUtilNumero.Numero2FormatoBonito(1234.5))
+            Assert.Equal("1.234,5", cUtilNumero.Numero2Formato(1234.5))
+            Assert.Equal("1.234.567,89", cUtilNumero.Numero2Formato(1234567.891))
             Assert.Equal("4,8 Mb", cUtilNumero.Bytes2Formato(5000000))
         End Using
         Assert.Equal("500 bytes", cUtilNumero.Bytes2Formato(500))
@@ -33,6 +35,7 @@ Public Class UtilidadTests
         Assert.False(cObj2Aux.Obj2Bool(0))
         Assert.True(cObj2Aux.Obj2Bool("2"))
         Assert.False(cUtilObject.Obj2Boolean(" No "))
+        Assert.False(cUtilObject.Obj2Boolean("false"))
         Assert.True(cUtilObject.Obj2Boolean(""))
         Assert.False(cUtilObject.Obj2Boolean(Nothing))
         Assert.True(cUtilObject.Obj2Boolean(-1))
@@ -49,6 +52,9 @@ Public Class UtilidadTests
         Assert.Equal(255, F.int_FontColor)
         F.Set_FontColor = "rojo"
         Assert.Equal(255, F.int_FontColor)
+        Using New Cultura("es-ES")
+            Assert.Equal("10.5", New cUtilFuente("Verdana|10.5pt").Fontsize)
+        End Using
     End Sub
 
     <Fact>
