@@ -18,7 +18,8 @@ Public Class cQueryGeneratorPgSql
 #Region "****************dialecto"
 
     ''' <summary>
-    ''' The parameters in the order their "?" are written by the last build, union parts included.
+    ''' The parameters in the order their "?" are written by the build under way, union parts
+    ''' included.
     ''' </summary>
     Private pEnOrden As New List(Of cParam)
 
@@ -34,39 +35,47 @@ Public Class cQueryGeneratorPgSql
     End Function
 
     ''' <summary>
-    ''' Binds the parameters of Sel in the order their "?" were written; the rest keep their order
-    ''' after them.
+    ''' Builds the statement and binds its parameters in the order their "?" were written; the rest
+    ''' keep their order after them.
     ''' </summary>
-    Private Function EnOrden(ByVal Sel As cSelect_) As cSelect_
-        Dim Antes As New List(Of DictionaryEntry)
+    Private Function EnOrden(ByVal Construye As Func(Of cSelect_)) As cSelect_
+        pEnOrden.Clear()
+        Dim Sel As cSelect_ = Construye()
+        Dim Antes As New Dictionary(Of String, Object)
         For Each E As DictionaryEntry In Sel.Paramters
-            Antes.Add(E)
+            Antes.Add(CStr(E.Key), E.Value)
         Next
         Sel.Paramters.Clear()
         For Each P As cParam In pEnOrden
-            Dim E As DictionaryEntry = Antes.Find(Function(A) CStr(A.Key) = P.Nombre)
-            If E.Key IsNot Nothing AndAlso Not Sel.Paramters.Contains(E.Key) Then Sel.Paramters.Add(E.Key, E.Value)
+            If Antes.ContainsKey(P.Nombre) AndAlso Not Sel.Paramters.Contains(P.Nombre) Then Sel.Paramters.Add(P.Nombre, Antes(P.Nombre))
         Next
-        For Each E As DictionaryEntry In Antes
+        For Each E In Antes
             If Not Sel.Paramters.Contains(E.Key) Then Sel.Paramters.Add(E.Key, E.Value)
         Next
         Return Sel
     End Function
 
-    Public Overrides Function Build_UNION(ByVal aQ As cQueryGen, ByRef aBuild_SQL As cSelect_) As String
-        Dim S As String = MyBase.Build_UNION(aQ, aBuild_SQL)
-        If TypeOf aQ Is cQueryGeneratorPgSql Then pEnOrden.AddRange(DirectCast(aQ, cQueryGeneratorPgSql).pEnOrden)
-        Return S
+    Public Overrides Function Build_SQL() As cSelect_
+        Return EnOrden(Function() MyBase.Build_SQL())
     End Function
 
     Public Overrides Function Build_Update() As cSelect_
-        pEnOrden.Clear()
-        Return EnOrden(MyBase.Build_Update())
+        Return EnOrden(Function() MyBase.Build_Update())
     End Function
 
     Public Overrides Function Build_Delete() As cSelect_
-        pEnOrden.Clear()
-        Return EnOrden(MyBase.Build_Delete())
+        Return EnOrden(Function() MyBase.Build_Delete())
+    End Function
+
+    ''' <summary>
+    ''' A union part's "?" go into this query's order where the part is written.
+    ''' </summary>
+    Public Overrides Function Build_UNION(ByVal aQ As cQueryGen, ByRef aBuild_SQL As cSelect_) As String
+        Dim Parte As cQueryGeneratorPgSql = TryCast(aQ, cQueryGeneratorPgSql)
+        If Parte IsNot Nothing Then Parte.pEnOrden.Clear()
+        Dim S As String = MyBase.Build_UNION(aQ, aBuild_SQL)
+        If Parte IsNot Nothing Then pEnOrden.AddRange(Parte.pEnOrden)
+        Return S
     End Function
 
     ''' <summary>
@@ -77,9 +86,7 @@ Public Class cQueryGeneratorPgSql
     End Function
 
     Public Overrides Function pStrBuild_SQL_(ByRef Build_SQL As cSelect_) As String
-        pEnOrden.Clear()
         Dim SQL As String = MyBase.pStrBuild_SQL_(Build_SQL)
-        EnOrden(Build_SQL)
         If Me.Top > 0 Then SQL &= " LIMIT " & Me.Top.ToString
         Return SQL
     End Function

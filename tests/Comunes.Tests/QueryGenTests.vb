@@ -190,6 +190,12 @@ Public Class QueryGenTests
                                 G.WhereCondition = New Q.cBooleanExp({New Q.cCond("id", Q.eTipoCond.MayorOIgualQue, G.AddParam("desde", 1, Q.eTipoDato.ValInt)), New Q.cCond("id", Q.eTipoCond.MenorOIgualQue, Hasta)})
                                 Return G
                             End Function
+                ' A union part's own parameters keep the order of its text too.
+                Dim EnRango As Q = Rango(BD.NewQueryGenerator)
+                EnRango.AddColumna("id")
+                Dim ConRango As Q = Parte(Q.eTipoCond.IgualQue, 3, "a")
+                ConRango.Unions.Add(EnRango)
+                Assert.Equal({"1", "2", "3"}, Db.Columna(ConRango.Build_And_Execute_Select, 0).OrderBy(Function(S) S))
                 Dim Upd As Q = Rango(BD.NewQueryGenerator)
                 Upd.AddValue("nom", "x", Q.eTipoDato.ValStr, "nombre")
                 Upd.Build_And_Execute_Update()

@@ -40,8 +40,9 @@ Public Class ZonaHorariaTests
             If Not Tz.IsAmbiguousTime(Momento) AndAlso Not Tz.IsInvalidTime(Momento) Then
                 Assert.True(TimeZoneInfo.ConvertTimeToUtc(Momento, Tz) = Z.ConvertTimeZoneDateToUTC(Momento), "local " & Momento.ToString("s"))
             End If
-            If Not Tz.IsInvalidTime(TimeZoneInfo.ConvertTimeFromUtc(Momento, Tz).AddTicks(-1)) Then
-                Assert.True(TimeZoneInfo.ConvertTimeFromUtc(Momento, Tz) = Z.ConvertUTCToTimeZoneDate(Momento), "UTC " & Momento.ToString("s"))
+            Dim EnZona As Date = TimeZoneInfo.ConvertTimeFromUtc(Momento, Tz)
+            If Not Tz.IsInvalidTime(EnZona.AddTicks(-1)) Then
+                Assert.True(EnZona = Z.ConvertUTCToTimeZoneDate(Momento), "UTC " & Momento.ToString("s"))
             End If
         Next
     End Sub
