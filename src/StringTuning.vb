@@ -14,13 +14,13 @@
         Dim i As Integer
 
         i = Len(pString)
-        Do
+        Do While i > 0
             If LCase(Separador) = LCase(Mid$(pString, i, 1)) Then
                 Exit Do
             Else
                 i = i - 1
             End If
-        Loop Until i = 0
+        Loop
 
         Return (IIf(i = 0, pString, Mid$(pString, i + 1)))
     End Function

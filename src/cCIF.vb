@@ -42,7 +42,8 @@ Option Explicit On
         If TablaLetras.IndexOf(Letra) < 0 Then
             Return False
         End If
-        If Not IsNumeric(Numero) Then
+        ' A blank at either end of the seven digits leaves fewer than seven after Trim.
+        If Numero.Length <> 7 OrElse Not IsNumeric(Numero) Then
             Return False
         End If
         ' The second, fourth and sixth digits are added as they are. The first, third, fifth and
@@ -55,9 +56,9 @@ Option Explicit On
             Sumatorio += Parcialsumatorio
         Next
         Dim Res As String
-        ' X and P take a letter from A to J. A total of 26 gives 10 - 6 = 4, so "D". Other letters
-        ' take the digit "4".
-        If Letra = "X" Or Letra = "P" Then
+        ' X, P, Q and S take a letter from A to J. A total of 26 gives 10 - 6 = 4, so "D". Other
+        ' letters take the digit "4".
+        If Letra = "X" Or Letra = "P" Or Letra = "Q" Or Letra = "S" Then
             Res = Chr(64 + (10 - (Sumatorio Mod 10)))
         Else
             Res = ((10 - (Sumatorio Mod 10)) Mod 10).ToString

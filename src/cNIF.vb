@@ -23,8 +23,9 @@ Public Class cNIF
         Me.pValor = Documento.ToUpper.Trim()
         If Me.NIFValido(Me.pValor) Then
             pEsValido = True
-            ' The number has at most 8 digits, so the padding length is never negative. Example:
-            ' 1234567L becomes 01234567L.
+            ' Blanks before the letter go, as NIFValido trims them, so the number has at most 8
+            ' digits and the padding length is never negative. Example: 1234567 L becomes 01234567L.
+            pValor = pValor.Substring(0, pValor.Length - 1).Trim & pValor.Substring(pValor.Length - 1)
             pValor = "000000000".Substring(0, 9 - pValor.Length) & pValor
         End If
     End Sub

@@ -297,12 +297,12 @@ End Class
 <Serializable>
 Public Class cUtilSistemInfo
     Private Declare Function GetVolumeInformation Lib "kernel32" Alias "GetVolumeInformationA" (ByVal lpRootPathName As String, ByVal lpVolumeNameBuffer As String, _
-       ByVal nVolumeNameSize As Long, ByVal lpVolumeSerialNumber As Long, ByVal lpMaximumComponentLength As Long, ByVal lpFileSystemFlags As Long, _
-       ByVal lpFileSystemNameBuffer As String, ByVal nFileSystemNameSize As Long) As Long
+       ByVal nVolumeNameSize As Integer, ByRef lpVolumeSerialNumber As Integer, ByRef lpMaximumComponentLength As Integer, ByRef lpFileSystemFlags As Integer, _
+       ByVal lpFileSystemNameBuffer As String, ByVal nFileSystemNameSize As Integer) As Integer
 
-    Private Declare Function WNetGetUser Lib "mpr.dll" Alias "WNetGetUserA" (ByVal lpName As String, ByVal lpUserName As String, ByVal lpnLength As Long) As Long
+    Private Declare Function WNetGetUser Lib "mpr.dll" Alias "WNetGetUserA" (ByVal lpName As String, ByVal lpUserName As String, ByRef lpnLength As Integer) As Integer
 
-    Private Declare Function GetComputerName Lib "kernel32" Alias "GetComputerNameA" (ByVal lpBuffer As String, ByVal nSize As Long) As Long
+    Private Declare Function GetComputerName Lib "kernel32" Alias "GetComputerNameA" (ByVal lpBuffer As String, ByRef nSize As Integer) As Integer
 
     Private Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal nBufferLength As Long, ByVal lpBuffer As String) As Long
     Private Declare Function GetTempFileName Lib "kernel32" Alias "GetTempFileNameA" (ByVal lpszPath As String, ByVal lpPrefixString As String, ByVal wUnique As Long, ByVal lpTempFileName As String) As Long
@@ -327,7 +327,7 @@ Public Class cUtilSistemInfo
             FileSysName = Space(256)
             FileSysNameLen = Len(FileSysName)
             SerialNumLen = Len(SerialNum)
-            Retval = GetVolumeInformation(RootPath, VolName, VolNameLen, SerialNum, 256, SysFlags, FileSysName, FileSysNameLen)
+            Retval = GetVolumeInformation(RootPath, VolName, VolNameLen, SerialNum, MaxCompLen, SysFlags, FileSysName, FileSysNameLen)
             NumSerie = CStr(SerialNum)
             Return NumSerie
         Catch ex As Exception

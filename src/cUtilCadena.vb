@@ -11,13 +11,14 @@ Imports System.Security.Cryptography
                                                          {"<input[^/]+?(?:\"".*?\""|'.*?'|.*?)*?>", ""},
                                                          {"(?i)\<button.*?\/\>", ""},
                                                          {"<button[^/]+?(?:\"".*?\""|'.*?'|.*?)*?>", ""},
-                                                         {"<script\s*>", "[Ð"},
+                                                         {"<script\b[^>]*>", "[Ð"},
                                                          {"<\/script\s*>", "ß]"},
-                                                         {"<textarea\s*>", "[Ð"},
+                                                         {"<textarea\b[^>]*>", "[Ð"},
                                                          {"<\/textarea\s*>", "ß]"},
-                                                         {"<select\s*>", "[Ð"},
+                                                         {"<select\b[^>]*>", "[Ð"},
                                                          {"<\/select\s*>", "ß]"},
-                                                         {"\[Ð[^ß]+ß]", ""}}
+                                                         {"\[Ð[^ß]*ß]", ""},
+                                                         {"(?<=<[^>]*)\son\w+\s*=\s*(?:\"".*?\""|'.*?'|[^\s>]+)", ""}}
 
     Public Shared Function ContanisIgnoreCase(Cadena As String, Search As String) As Boolean
         If Cadena Is Nothing Then Return False
@@ -262,7 +263,7 @@ Error1:
 
     Public Shared Function Str2JavascriptParametro(Cadena As String, TipoComilla As String) As String
         If Cadena Is Nothing Then Return "null"
-        Cadena = Cadena.Replace(TipoComilla, "\" & TipoComilla) _
+        Cadena = Cadena.Replace("\", "\\").Replace(TipoComilla, "\" & TipoComilla) _
                        .Replace(vbCrLf, "\n") _
                        .Replace(vbLf, "\n") _
                        .Replace(vbCr, "\n") _
@@ -426,7 +427,7 @@ Error1:
     End Function
     Public Shared Function Str2Num(Cadena As String, Optional ValorAlternativo As Double = 0) As Double
         Try
-            If IsNumeric(Cadena) Then Return Val(Cadena)
+            If IsNumeric(Cadena) Then Return CDbl(Cadena)
         Catch ex As Exception
 
         End Try
@@ -434,7 +435,7 @@ Error1:
     End Function
     Public Shared Function Str2StrNum(Cadena As String, Optional ValorAlternativo As String = "") As String
         Try
-            If IsNumeric(Cadena) Then Return Val(Cadena).ToString
+            If IsNumeric(Cadena) Then Return CDbl(Cadena).ToString
         Catch ex As Exception
 
         End Try

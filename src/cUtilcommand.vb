@@ -14,11 +14,14 @@ Public Class cUtilcommand
 
             MensajeError = ""
             Respuesta = ""
-            Dim tool As Process
             ' "/c" makes cmd.exe exit after the command, so ReadToEnd returns once the command
-            ' finishes.
-            tool = Process.Start(New ProcessStartInfo("cmd.exe") With {.Arguments = "/c " & Commando, .CreateNoWindow = True, .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
-            Respuesta = tool.StandardOutput.ReadToEnd()
+            ' finishes. The error output is read, and dropped, as it comes, so a full pipe never
+            ' stops the command.
+            Using tool As Process = Process.Start(New ProcessStartInfo("cmd.exe") With {.Arguments = "/c " & Commando, .CreateNoWindow = True, .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+                tool.BeginErrorReadLine()
+                Respuesta = tool.StandardOutput.ReadToEnd()
+                tool.WaitForExit()
+            End Using
             Return True
         Catch ex As Exception
             MensajeError = ex.Message

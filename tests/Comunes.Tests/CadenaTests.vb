@@ -23,6 +23,7 @@ Public Class CadenaTests
         Assert.Equal("c.txt", cUtilCadena.CortarPorElFinal("a\b\c.txt", "\"))
         Assert.Equal("c.txt", New StringTuning("a\b\c.txt").CortarPorElFinal("\"))
         Assert.Equal("sin", New StringTuning("sin").CortarPorElFinal("\"))
+        Assert.Equal("", New StringTuning("").CortarPorElFinal("\"))
         Dim Antes As String = ""
         Assert.Equal("c", cUtilCadena.CortarPor("a/b/c", "/", True, Antes))
         Assert.Equal("a/b/", Antes)
@@ -75,8 +76,10 @@ Public Class CadenaTests
         Assert.Equal("a+b%26c%3d", cUtilCadena.Str2URLParam("a b&c="))
         Assert.Equal("'it\'s\n50\%'", cUtilCadena.Str2JavascriptParametro("it's" & vbCrLf & "50%"))
         Assert.Equal("null", cUtilCadena.Str2JavascriptParametro(Nothing))
+        Assert.Equal("'c:\\d\\\'x\\'", cUtilCadena.Str2JavascriptParametro("c:\d\'x\"))
         Assert.Equal("&lt;b&gt;&amp;", cUtilCadena.Str2InnerHtmlEncode("<b>&"))
         Assert.Equal("<p>hola</p>", cUtilCadena.SanitizeHTML("<p>hola</p><script>alert(1)</script><input type=""text"" />"))
+        Assert.Equal("<p class=""a"">hola</p>", cUtilCadena.SanitizeHTML("<p class=""a"" onclick=""alert(1)"" onmouseover=x>hola</p><script src=""x.js"" type=""text/javascript""></script>"))
     End Sub
 
     <Fact>
@@ -84,6 +87,10 @@ Public Class CadenaTests
         Assert.Equal(12, cUtilCadena.Str2Int("12"))
         Assert.Equal(-1, cUtilCadena.Str2Int("doce", -1))
         Assert.Equal(2.5, cUtilCadena.Str2Num("2.5"))
+        Using New Cultura("es-ES")
+            Assert.Equal(1234.5, cUtilCadena.Str2Num("1.234,5"))
+            Assert.Equal("2,5", cUtilCadena.Str2StrNum("2,5"))
+        End Using
         Assert.True(cUtilCadena.Str2Bool("Sí"))
         Assert.False(cUtilCadena.Str2Bool("0", True))
         Assert.True(cUtilCadena.Str2Bool("quizá", True))

@@ -10,6 +10,7 @@ Public Class IdentidadTests
         Dim Corto As New cNIF(" 1234567l ")
         Assert.True(Corto.EsValido)
         Assert.Equal("01234567L", Corto.ToString)
+        Assert.Equal("12345678Z", New cNIF("12345678 z").ToString)
         Assert.Equal("", cNIF.CalculaLetraNIF(22))
         Assert.False(cNIF.NIFValido("123456789Z"))
         Assert.False(cNIF.NIFValido(Nothing))
@@ -26,6 +27,8 @@ Public Class IdentidadTests
     <InlineData("B12345675", False)>
     <InlineData("Z12345674", False)>
     <InlineData("B1234.674", False)>
+    <InlineData("B 1234564", False)>
+    <InlineData("Q1234567D", True)>
     Public Sub CifControlCharacter(ByVal Documento As String, ByVal Valido As Boolean)
         Assert.Equal(Valido, New cCIF(Documento).EsValido)
     End Sub

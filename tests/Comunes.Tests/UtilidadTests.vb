@@ -141,6 +141,10 @@ Public Class UtilidadTests
         Assert.True(cUtilcommand.Run("echo hola | tr a-z A-Z", Respuesta, MensajeError))
         Assert.Equal("HOLA" & vbLf, Respuesta)
         Assert.Equal("", MensajeError)
+        ' More error output than a pipe holds must not stop the command.
+        Dim Corre As Task(Of Boolean) = Task.Run(Function() cUtilcommand.Run("head -c 300000 /dev/zero >&2; echo fin", Respuesta, MensajeError))
+        Assert.True(Corre.Wait(30000) AndAlso Corre.Result)
+        Assert.Equal("fin" & vbLf, Respuesta)
     End Sub
 
 End Class
