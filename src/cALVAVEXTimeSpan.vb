@@ -119,7 +119,7 @@ Imports System.Drawing.Imaging
             SHou = Value.Substring(Value.Length - 4, 2)
             sday = Value.Substring(Value.Length - 6, 2)
             sMes = Value.Substring(Value.Length - 8, 2)
-            Sanio = Value.Substring(Value.Length - 12, 4 + Value.Length - 12)
+            Sanio = Value.Substring(0, Value.Length - 8)
             ' When any part is not numeric, the span stays zero and the text parts keep their
             ' previous values.
             If (IsNumeric(Smin) And IsNumeric(SHou) And IsNumeric(sday) And IsNumeric(sMes) And IsNumeric(Sanio)) Then

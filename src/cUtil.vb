@@ -430,7 +430,9 @@ Public Class cTimeZoneInfo
         Dim AccesoRegistro As RegistryKey
         AccesoRegistro = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\TimeZoneInformation", RegistryKeyPermissionCheck.Default, System.Security.AccessControl.RegistryRights.ExecuteKey)
         If AccesoRegistro Is Nothing Then Return Nothing
-        Return CType(AccesoRegistro.GetValue("TimeZoneKeyName", Nothing, RegistryValueOptions.None), String)
+        Using AccesoRegistro
+            Return CType(AccesoRegistro.GetValue("TimeZoneKeyName", Nothing, RegistryValueOptions.None), String)
+        End Using
     End Function
 
     Public Shared Function LocalTimeZoneInfo() As cTimeZoneInfo
@@ -463,7 +465,9 @@ Public Class cTimeZoneInfo
             For year = FirstEntry To LastEntry
                 tzis.Add(year, New RegistrycTimeZoneInformation(CType(subkey.GetValue(year.ToString, Nothing, RegistryValueOptions.None), Byte())))
             Next
+            subkey.Close()
         End If
+        AccesoRegistro.Close()
         Return New cTimeZoneInfo(tzis, id)
     End Function
 
