@@ -219,6 +219,10 @@ Public Class cBDOracle
         mTransactionCount = 0
       End If
     Catch ex As Exception
+      ' The failed transaction is over; it is dropped and the error reported.
+      mTransaction = Nothing
+      mTransactionCount = 0
+      TrataExcepcion(ex)
     End Try
   End Sub
   Public Overrides Sub rollbacktransaction()
@@ -235,6 +239,9 @@ Public Class cBDOracle
         mTransactionRollbackPendiente = True
       End If
     Catch ex As Exception
+      mTransaction = Nothing
+      mTransactionCount = 0
+      TrataExcepcion(ex)
     End Try
   End Sub
 

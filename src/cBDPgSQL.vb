@@ -179,16 +179,16 @@ Public Class cBDPgSQL
 
     Public Overrides Sub CommitTransaction()
         Try
-            ' Any error from COMMIT is swallowed, so the caller gets no signal that the commit
-            ' failed.
+            ' An error from COMMIT is reported as any other, since the changes are then lost.
             EjecutarComando("COMMIT", -1, False, CDebugItem.eTipoCodigo.System, String.Empty)
         Catch ex As Exception
+            TrataExcepcion(ex)
         End Try
     End Sub
 
     Public Overrides Sub rollbacktransaction()
         Try
-            ' Any error from ROLLBACK is swallowed in the same way.
+            ' Any error from ROLLBACK is swallowed.
             EjecutarComando("ROLLBACK", -1, False, CDebugItem.eTipoCodigo.System, String.Empty)
         Catch ex As Exception
         End Try

@@ -461,14 +461,14 @@ Public Class cBDSqlServer
     End Sub
 
     ''' <summary>
-    ''' Errors are swallowed, so commit and rollback never throw. This includes the case where no
-    ''' transaction is open.
+    ''' A failed commit is reported through TrataExcepcion. Rollback errors are swallowed, so
+    ''' rollback never throws, even where no transaction is open.
     ''' </summary>
     Public Overloads Overrides Sub CommitTransaction()
         Try
             EjecutarComando("COMMIT TRANSACTION", -1, False, CDebugItem.eTipoCodigo.System, String.Empty)
         Catch ex As Exception
-
+            TrataExcepcion(ex)
         End Try
     End Sub
 

@@ -250,11 +250,11 @@ Public Class cBaseDatosODBC
 
     Public Overrides Sub CommitTransaction()
 
-        ' A failed commit is not reported to the caller.
+        ' A failed commit is reported to the caller.
         Try
             EjecutarComando("COMMIT TRANSACTION", -1, False, CDebugItem.eTipoCodigo.System, String.Empty)
         Catch ex As Exception
-
+            TrataExcepcion(ex)
         End Try
     End Sub
 

@@ -89,12 +89,17 @@ Public Class ComandoTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' A repeated id fails only at the commit.
+    ''' </summary>
+    Private Const Unico As String = "id INT UNIQUE DEFERRABLE INITIALLY DEFERRED"
+
     <Theory>
     <InlineData(enumtipoconexion.PostgreSQL)>
     <InlineData(enumtipoconexion.odbc)>
     Public Sub TransactionsCommitAndRollBack(ByVal Conexion As enumtipoconexion)
         Dim BD As cbasedatos = Db.AbrirCon(Conexion)
-        Db.ConTabla(BD, "id INT",
+        Db.ConTabla(BD, Unico,
             Sub(Tabla)
                 BD.BeginTransaction()
                 BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (1)")
@@ -103,6 +108,11 @@ Public Class ComandoTests
                 BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (2)")
                 BD.rollbacktransaction()
                 Assert.Equal(1, Cuenta(BD, Tabla))
+                ' A commit that the database refuses is reported.
+                BD.BeginTransaction()
+                BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (1)")
+                Assert.ThrowsAny(Of Exception)(Sub() BD.CommitTransaction())
+                Assert.Equal(1, Cuenta(BD, Tabla))
             End Sub)
     End Sub
 
@@ -110,7 +120,7 @@ Public Class ComandoTests
     Public Sub OracleTransactionsNestAndCommitOnTheLastCommit()
         Dim BD As cbasedatos = Db.AbrirOracle()
         Dim Otra As cbasedatos = Db.AbrirOracle()
-        Db.ConTabla(BD, "id INT",
+        Db.ConTabla(BD, Unico,
             Sub(Tabla)
                 BD.BeginTransaction()
                 BD.BeginTransaction()
@@ -137,6 +147,15 @@ Public Class ComandoTests
                 BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (15)")
                 BD.CommitTransaction()
                 Assert.Equal(2, Cuenta(Otra, Tabla))
+
+                ' A refused commit is reported and its transaction dropped; the next one commits.
+                BD.BeginTransaction()
+                BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (1)")
+                Assert.ThrowsAny(Of Exception)(Sub() BD.CommitTransaction())
+                BD.BeginTransaction()
+                BD.EjecutarComando("INSERT INTO " & Tabla & " VALUES (16)")
+                BD.CommitTransaction()
+                Assert.Equal(3, Cuenta(Otra, Tabla))
             End Sub)
         Otra.Cerrar()
     End Sub
