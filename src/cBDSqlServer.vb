@@ -318,11 +318,12 @@ Public Class cBDSqlServer
                 Case DbType.Int16,
                     DbType.Int32,
                     DbType.Int64,
-                    DbType.Single,
                     DbType.UInt16,
                     DbType.UInt32,
                     DbType.UInt64
                     Return "INT;"
+                Case DbType.Single
+                    Return "REAL;"
                 Case DbType.Currency,
                     DbType.VarNumeric
                     If Not P.Value Is Nothing Then

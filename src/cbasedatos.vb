@@ -487,10 +487,10 @@ Public Class cbasedatos
                                             End While
                                         End If
                                         Dim value As Object = DbDr_.GetValue(fieldnum)
-                                        ' A NULL in the first row gives a column of the default
-                                        ' String type, whatever the later rows hold.
+                                        ' A NULL in the first row gives a column of the type the
+                                        ' reader declares for it.
                                         If value Is System.DBNull.Value Then
-                                            Dim cc As New DataColumn(fieldname)
+                                            Dim cc As New DataColumn(fieldname, DbDr_.GetFieldType(fieldnum))
                                             dt.Columns.Add(cc)
                                         Else
                                             Dim cc As New DataColumn(fieldname, value.GetType())
@@ -825,8 +825,11 @@ Public Class cbasedatos
         ' statement.
         If Not m_soybdlog Then
             Dim BDetc As cbasedatos = AbrirBaseDeDatosParaLogs
-            BDetc.EjecutarComando(TxtSql, Timeout, False, DbgTipo, DbgInfo, Params)
-            BDetc.Cerrar()
+            Try
+                BDetc.EjecutarComando(TxtSql, Timeout, False, DbgTipo, DbgInfo, Params)
+            Finally
+                BDetc.Cerrar()
+            End Try
         End If
     End Sub
 
@@ -842,12 +845,15 @@ Public Class cbasedatos
             DevuelveID_or_ReadedRows = 0
         Else
             Dim BDetc As cbasedatos = AbrirBaseDeDatosParaLogs
-            aSel.Open_(BDetc, Timeout, DbgTipo, DbgInfo)
-            If Not aSel.EOF Then
-                DevuelveID_or_ReadedRows = aSel.Campo(0)
-            End If
-            aSel.Close()
-            BDetc.Cerrar()
+            Try
+                aSel.Open_(BDetc, Timeout, DbgTipo, DbgInfo)
+                If Not aSel.EOF Then
+                    DevuelveID_or_ReadedRows = aSel.Campo(0)
+                End If
+            Finally
+                aSel.Close()
+                BDetc.Cerrar()
+            End Try
         End If
         Return DevuelveID_or_ReadedRows
 
@@ -1096,23 +1102,23 @@ Public Class cbasedatos
 
         Try
 
-            Dim fs As System.IO.FileStream
-            fs = New FileStream(RutaFichero, FileMode.Open, FileAccess.Read)
-            'Leemos, del fichero el contenido
-            Dim flength As Integer
-            ' The array is declared by its upper bound, so Length - 1 gives exactly the file size
-            ' and Length gives one extra zero byte. A 100-byte file yields 100 bytes, or 101 in
-            ' the old-format case, matching what GuardarArchivo(buffer) does.
-            If Me.TratamientoDeFicherosAntiguo Then
-                flength = Convert.ToInt32(fs.Length)
-            Else
-                flength = Convert.ToInt32(fs.Length) - 1
-            End If
-            Dim buffer(flength) As Byte
-            fs.Read(buffer, 0, Convert.ToInt32(fs.Length))
-            fs.Close()
+            Using fs As New FileStream(RutaFichero, FileMode.Open, FileAccess.Read)
+                'Leemos, del fichero el contenido
+                Dim flength As Integer
+                ' The array is declared by its upper bound, so Length - 1 gives exactly the file
+                ' size and Length gives one extra zero byte. A 100-byte file yields 100 bytes, or
+                ' 101 in the old-format case, matching what GuardarArchivo(buffer) does.
+                If Me.TratamientoDeFicherosAntiguo Then
+                    flength = Convert.ToInt32(fs.Length)
+                Else
+                    flength = Convert.ToInt32(fs.Length) - 1
+                End If
+                Dim buffer(flength) As Byte
+                fs.Read(buffer, 0, Convert.ToInt32(fs.Length))
+                fs.Close()
 
-            Return pGuardarArchivo(TableName, FieldName, WhereCond, buffer)
+                Return pGuardarArchivo(TableName, FieldName, WhereCond, buffer)
+            End Using
 
         Catch ex As Exception
             TrataExcepcion(ex)
@@ -1233,16 +1239,18 @@ Public Class cbasedatos
         Try
 
             Dim fich As String = System.IO.Path.GetTempFileName
-            Dim outStream As New System.IO.FileStream(fich, IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite)
-            ' Always saved as PNG, whatever the source format, by way of a temporary file. Any
-            ' failure returns Nothing without going through TrataExcepcion.
-            img.Save(outStream, System.Drawing.Imaging.ImageFormat.Png)
-            outStream.Position = 0
-            Dim t As Integer = CInt(outStream.Length)
-            Dim bytes(t - 1) As Byte
-            outStream.Read(bytes, 0, t)
-            outStream.Close()
-            Return bytes
+            ' Always saved as PNG, whatever the source format, by way of a temporary file that is
+            ' closed and deleted however the save ends. Any failure returns Nothing without going
+            ' through TrataExcepcion.
+            Using outStream As New System.IO.FileStream(fich, IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.None, 4096, IO.FileOptions.DeleteOnClose)
+                img.Save(outStream, System.Drawing.Imaging.ImageFormat.Png)
+                outStream.Position = 0
+                Dim t As Integer = CInt(outStream.Length)
+                Dim bytes(t - 1) As Byte
+                outStream.Read(bytes, 0, t)
+                outStream.Close()
+                Return bytes
+            End Using
 
         Catch ex As Exception
             Return Nothing

@@ -59,7 +59,9 @@ Public Class ArchivoTests
         Dim BD As cbasedatos = Db.AbrirPg()
         Using Bmp As New Drawing.Bitmap(3, 2)
             Bmp.SetPixel(1, 1, Drawing.Color.Red)
+            Dim Temporales As Integer = Directory.GetFiles(Path.GetTempPath, "tmp*.tmp").Length
             Dim Bytes() As Byte = BD.Image2Bytes(Bmp)
+            Assert.Equal(Temporales, Directory.GetFiles(Path.GetTempPath, "tmp*.tmp").Length)
             Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, Bytes.Take(4).ToArray)
             Dim Img As Drawing.Bitmap = CType(BD.Bytes2Image(Bytes), Drawing.Bitmap)
             Assert.Equal(Drawing.Color.Red.ToArgb, Img.GetPixel(1, 1).ToArgb)
