@@ -927,10 +927,14 @@ Public Class cQueryGen
     End Function
 
     ''' <summary>
-    ''' XDefecto adds no direction, leaving the engine's default order.
+    ''' XDefecto adds no direction, leaving the engine's default order. An alias belongs to the
+    ''' select list, so it is left out here.
     ''' </summary>
     Public Overridable Function PrepareOrderBy(ByVal aOrder As cExp)
+        Dim AliasAs As String = aOrder.AliasAs
+        aOrder.AliasAs = String.Empty
         Dim sql = Expresion(aOrder)
+        aOrder.AliasAs = AliasAs
         Select Case aOrder.TipoOrden
             Case eTipoOrderBy.ASC
                 sql += " ASC "

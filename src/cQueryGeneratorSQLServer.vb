@@ -14,6 +14,14 @@ Public Class cQueryGeneratorSQLServer
         Return "SELECT GETDATE();"
     End Function
 
+    ''' <summary>
+    ''' SCOPE_IDENTITY gives the id of this insert, whatever other sessions insert meanwhile.
+    ''' </summary>
+    Public Overrides Function QueryNewId(ByVal AutonumericIdentityColumn As String) As String
+        If cUtilCadena.IsNull(AutonumericIdentityColumn) Then Return String.Empty
+        Return " SELECT SCOPE_IDENTITY() " & AutonumericIdentityColumn & ";"
+    End Function
+
 #End Region
 #Region "****************dialecto"
 

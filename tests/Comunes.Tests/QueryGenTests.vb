@@ -85,12 +85,12 @@ Public Class QueryGenTests
                 Assert.Equal(3, CInt(Sel.Campo("n")))
                 Assert.Equal(10D, CDec(Sel.Campo("mayor")))
 
-                ' LOWER takes the alias and the order, its column the table; one OR group alone
-                ' is the whole condition.
+                ' LOWER takes the alias and the order, its column the table, and ORDER BY leaves
+                ' the alias out; one OR group alone is the whole condition.
                 Dim Minus As Q = BD.NewQueryGenerator
                 Minus.Table = Tabla
                 Minus.AddColumna(New Q.cExpColToLower("nombre", "minus", Tabla))
-                Minus.OrderBy.Add(New Q.cExpColToLower("nombre", "", Tabla, Q.eTipoOrderBy.DESC))
+                Minus.OrderBy.Add(New Q.cExpColToLower("nombre", "orden", Tabla, Q.eTipoOrderBy.DESC))
                 Minus.WhereCondition = New Q.cBooleanExp
                 Minus.WhereCondition.AddCond(New Q.cBooleanExp({New Q.cCond("id", Q.eTipoCond.IgualQue, "1"), New Q.cCond("id", Q.eTipoCond.IgualQue, "2")}, Q.eBooleanCond.BoolOr))
                 Assert.Equal({"luis", "ana"}, Db.Columna(Minus.Build_And_Execute_Select, "minus"))
@@ -290,6 +290,10 @@ Public Class QueryGenTests
         Assert.Equal("SELECT TOP 2 [Fecha Alta] ,ISNULL(importe, 0) imp ,(a + b) FROM Pedidos WHERE (id = @id)", Normaliza(Sql.Query))
         Assert.Equal(7L, Sql.Paramters("id"))
         Assert.Equal(7L, Sql.GetParamValue("id"))
+        Dim Ins As Q = New cBDSqlServer(New cConexionString("Server=x")).NewQueryGenerator
+        Ins.Table = "Pedidos"
+        Ins.AddValue("n", "x", Q.eTipoDato.ValStr, "nombre")
+        Assert.EndsWith("SELECT SCOPE_IDENTITY() id;", Normaliza(Ins.Build_Insert("id").Query))
         Dim Ora As cSelect_ = Texto(New cBDOracle(New cConexionString("x", eEstilocadenadeconexion.dotnet, enumtipoconexion.oracle, enumtipoBaseDeDatos.oracle)))
         Assert.Equal("SELECT ""Fecha Alta"" ,NVL(importe, 0) imp ,(a || b) FROM Pedidos WHERE (id = :id) FETCH FIRST 2 ROWS ONLY", Normaliza(Ora.Query))
     End Sub
