@@ -406,9 +406,9 @@ Public Class cTimeZoneInfo
     Public Descripcion As String = String.Empty
 
     '-- Variables y estructuras para leer el registro
-    Private _tzis As Dictionary(Of Integer, RegistrycTimeZoneInformation)
+    Private _tzis As Dictionary(Of Integer, RegistryTimeZoneInformation)
 
-    Public Sub New(ByVal tzis As Dictionary(Of Integer, RegistrycTimeZoneInformation), ByVal aId As String)
+    Public Sub New(ByVal tzis As Dictionary(Of Integer, RegistryTimeZoneInformation), ByVal aId As String)
         _tzis = tzis
         If Not String.IsNullOrEmpty(aId) Then
             _Id = aId.Trim.ToLower
@@ -426,7 +426,6 @@ Public Class cTimeZoneInfo
     ''' then passes that on to Create.
     ''' </summary>
     Public Shared Function LocalTimeZoneId() As String
-        Dim tzis As New Dictionary(Of Integer, RegistrycTimeZoneInformation)
         Dim AccesoRegistro As RegistryKey
         AccesoRegistro = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\TimeZoneInformation", RegistryKeyPermissionCheck.Default, System.Security.AccessControl.RegistryRights.ExecuteKey)
         If AccesoRegistro Is Nothing Then Return Nothing
@@ -444,7 +443,7 @@ Public Class cTimeZoneInfo
     ''' opened, and the stored Id is trimmed and lower-cased by the constructor.
     ''' </summary>
     Public Shared Function Create(id As String) As cTimeZoneInfo
-        Dim tzis As New Dictionary(Of Integer, RegistrycTimeZoneInformation)
+        Dim tzis As New Dictionary(Of Integer, RegistryTimeZoneInformation)
 
         If id Is Nothing Then id = String.Empty
 
@@ -453,7 +452,7 @@ Public Class cTimeZoneInfo
             Return Nothing
         End If
         ' Key -1 holds the base rule and cannot clash with a year key.
-        tzis.Add(-1, New RegistrycTimeZoneInformation(CType(AccesoRegistro.GetValue("TZI", Nothing, RegistryValueOptions.None), Byte())))
+        tzis.Add(-1, New RegistryTimeZoneInformation(CType(AccesoRegistro.GetValue("TZI", Nothing, RegistryValueOptions.None), Byte())))
 
         Dim subkey As RegistryKey = AccesoRegistro.OpenSubKey("Dynamic DST")
         If subkey IsNot Nothing Then
@@ -463,7 +462,7 @@ Public Class cTimeZoneInfo
             Dim LastEntry As Integer = Convert.ToInt32(subkey.GetValue("LastEntry"))
             Dim year As Integer
             For year = FirstEntry To LastEntry
-                tzis.Add(year, New RegistrycTimeZoneInformation(CType(subkey.GetValue(year.ToString, Nothing, RegistryValueOptions.None), Byte())))
+                tzis.Add(year, New RegistryTimeZoneInformation(CType(subkey.GetValue(year.ToString, Nothing, RegistryValueOptions.None), Byte())))
             Next
             subkey.Close()
         End If
@@ -504,7 +503,7 @@ Public Class cTimeZoneInfo
     ''' and 12:00 in summer gives 10:00 UTC.
     ''' </summary>
     Public Function ConvertTimeZoneDateToUTC(aTimeZoneDate As DateTime) As DateTime
-        Dim tzi As RegistrycTimeZoneInformation
+        Dim tzi As RegistryTimeZoneInformation
         ' Years listed under Dynamic DST use their own entry. Any other year falls back to the
         ' base TZI stored under key -1.
         If Not _tzis.TryGetValue(aTimeZoneDate.Year, tzi) Then
@@ -537,7 +536,7 @@ Public Class cTimeZoneInfo
     ''' of added.
     ''' </summary>
     Public Function ConvertUTCToTimeZoneDate(utc As DateTime) As DateTime
-        Dim tzi As RegistrycTimeZoneInformation
+        Dim tzi As RegistryTimeZoneInformation
         If Not _tzis.TryGetValue(utc.Year, tzi) Then
             tzi = _tzis(-1)
         End If
@@ -595,7 +594,6 @@ Public Class cTimeZoneInfo
 
 
 #Region "REGISTRY"
-#Region "REGISTRY"
     <StructLayout(LayoutKind.Sequential)> _
     <Serializable> _
     Public Structure SystemTime
@@ -610,7 +608,7 @@ Public Class cTimeZoneInfo
     End Structure
     <StructLayout(LayoutKind.Sequential)> _
     <Serializable> _
-    Public Structure RegistrycTimeZoneInformation
+    Public Structure RegistryTimeZoneInformation
         Public Bias As Integer
         Public StandardBias As Integer
         Public DaylightBias As Integer
@@ -645,7 +643,6 @@ Public Class cTimeZoneInfo
 
         End Sub
     End Structure
-#End Region
 #End Region
 
 
