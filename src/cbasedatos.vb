@@ -460,7 +460,6 @@ Public Class cbasedatos
                     aDa.Fill(dt)
                 Else
 
-                    Dim hola2 As New DataTable
                     ' This branch reads through a DbDataReader instead of aDa.Fill and builds the
                     ' table by hand. Column types come from the values in the first row.
                     Dim DbDr_ As DbDataReader = aDa.SelectCommand.ExecuteReader()
@@ -533,13 +532,12 @@ Public Class cbasedatos
                 aDa.Dispose()
 
                 'aquí obtenemos el tiempo de ejecución
-                Dim hola As TimeSpan = DateTime.Now - FHDesdeSelect
-                Dim milisegundos As Integer = hola.Milliseconds
+                Dim Duracion As TimeSpan = DateTime.Now - FHDesdeSelect
 
                 'to debug
                 If Not (de Is Nothing) Then
                     ' The whole interval in milliseconds, so a 2.3 s query records 2300.
-                    de.Mseg = CInt(hola.TotalMilliseconds)
+                    de.Mseg = CInt(Duracion.TotalMilliseconds)
                 End If
 
                 Return dt
@@ -652,12 +650,11 @@ Public Class cbasedatos
                 aDa.Dispose()
 
                 'aquí obtenemos el tiempo de ejecución
-                Dim hola As TimeSpan = DateTime.Now - FHDesdeSelect
-                Dim milisegundos As Integer = hola.Milliseconds
+                Dim Duracion As TimeSpan = DateTime.Now - FHDesdeSelect
 
                 'to debug
                 If Not (de Is Nothing) Then
-                    de.Mseg = CInt(hola.TotalMilliseconds)
+                    de.Mseg = CInt(Duracion.TotalMilliseconds)
                 End If
 
                 Return ds
@@ -770,12 +767,11 @@ Public Class cbasedatos
                 If Not (aTransaction Is Nothing) Then aTransaction.Rollback()
             End Try
 
-            Dim hola As TimeSpan = DateTime.Now - FHDesdeSelect
-            Dim milisegundos As Integer = hola.Milliseconds
+            Dim Duracion As TimeSpan = DateTime.Now - FHDesdeSelect
 
             'to debug
             If Not (de Is Nothing) Then
-                de.Mseg = CInt(hola.TotalMilliseconds)
+                de.Mseg = CInt(Duracion.TotalMilliseconds)
             End If
 
             Return reg
@@ -824,11 +820,11 @@ Public Class cbasedatos
         ' so this needs a class that overrides it. The log connection is closed after each
         ' statement.
         If Not m_soybdlog Then
-            Dim BDetc As cbasedatos = AbrirBaseDeDatosParaLogs
+            Dim BDLog As cbasedatos = AbrirBaseDeDatosParaLogs
             Try
-                BDetc.EjecutarComando(TxtSql, Timeout, False, DbgTipo, DbgInfo, Params)
+                BDLog.EjecutarComando(TxtSql, Timeout, False, DbgTipo, DbgInfo, Params)
             Finally
-                BDetc.Cerrar()
+                BDLog.Cerrar()
             End Try
         End If
     End Sub
@@ -844,15 +840,15 @@ Public Class cbasedatos
         If m_soybdlog Then
             DevuelveID_or_ReadedRows = 0
         Else
-            Dim BDetc As cbasedatos = AbrirBaseDeDatosParaLogs
+            Dim BDLog As cbasedatos = AbrirBaseDeDatosParaLogs
             Try
-                aSel.Open_(BDetc, Timeout, DbgTipo, DbgInfo)
+                aSel.Open_(BDLog, Timeout, DbgTipo, DbgInfo)
                 If Not aSel.EOF Then
                     DevuelveID_or_ReadedRows = aSel.Campo(0)
                 End If
             Finally
                 aSel.Close()
-                BDetc.Cerrar()
+                BDLog.Cerrar()
             End Try
         End If
         Return DevuelveID_or_ReadedRows
@@ -969,8 +965,8 @@ Public Class cbasedatos
             atable = New DataTable
             Me.DataAdapter_FillDataTable(da, atable)
 
-            Dim te As TimeSpan = DateTime.Now - FHDesdeSelect
-            If Not (de Is Nothing) Then de.Mseg = CInt(te.TotalMilliseconds)
+            Dim Duracion As TimeSpan = DateTime.Now - FHDesdeSelect
+            If Not (de Is Nothing) Then de.Mseg = CInt(Duracion.TotalMilliseconds)
 
         Catch ex As Exception
             atable = Nothing
