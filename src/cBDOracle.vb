@@ -170,7 +170,7 @@ Public Class cBDOracle
 
   Overrides Function MaxIntValue() As Long
     ' 2^31 - 1 has ten digits, so it fits the NUMBER(10,0) integer columns.
-    Return 2147483647
+    Return Int32.MaxValue
   End Function
 
   Overrides Function Now() As Date

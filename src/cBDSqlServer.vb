@@ -200,7 +200,7 @@ Public Class cBDSqlServer
     End Function
 
     Public Overrides Function MaxIntValue() As Long
-        MaxIntValue = 2147483647
+        MaxIntValue = Int32.MaxValue
     End Function
 
 

@@ -273,8 +273,7 @@ Public Class cbasedatos
     End Sub
 
     Public Overridable Function MaxIntValue() As Long
-        ' Int32.MaxValue.
-        Return 2147483647
+        Return Int32.MaxValue
     End Function
 
 
