@@ -11,10 +11,10 @@ Public Class cUtilFechaHora
         Try
             Dim vdiaFecha As Integer = Dia(Fech)
             Dim vmesFecha As Integer = Mes(Fech)
-            Dim vAnoFecha As String = CStr(Ano(Fech))
+            Dim vAnoFecha As Integer = Ano(Fech)
             ' Built from its parts, so no culture reads the day as the month. A two-digit year
             ' counts as CDate counts it: 240305 gives 5 Mar 2024.
-            Fecha2Date = New Date(Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(CInt(vAnoFecha)), vmesFecha, vdiaFecha)
+            Fecha2Date = New Date(Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(vAnoFecha), vmesFecha, vdiaFecha)
         Catch ex As Exception
             ' Any value that is not a date, such as 0 (month and day 0), returns Date.MinValue
             ' instead of throwing.
@@ -38,14 +38,14 @@ Public Class cUtilFechaHora
 
             If Separador Is Nothing Then Separador = "/"
 
-            Dim vmacrop() As String = Cad.Split(New String() {Separador}, 10, StringSplitOptions.None)
-            If vmacrop.Length <> 3 Then
+            Dim vPartes() As String = Cad.Split(New String() {Separador}, 10, StringSplitOptions.None)
+            If vPartes.Length <> 3 Then
                 Return 0
             End If
 
             ' Parts are read as year, month and day in that order, so "2024/3/5" gives 20240305.
             ' Any other part count returns 0.
-            Dim aFecha As Long = Val(vmacrop(0)) * 10000 + Val(vmacrop(1)) * 100 + Val(vmacrop(2))
+            Dim aFecha As Long = Val(vPartes(0)) * 10000 + Val(vPartes(1)) * 100 + Val(vPartes(2))
             Return aFecha
         Catch ex As Exception
             Return 0
@@ -386,13 +386,13 @@ Public Class cUtilFechaHora
             Return 0
         End If
 
-        Dim vmacrop() As String = fMinutos.Split(New String() {Car}, StringSplitOptions.None)
+        Dim vPartes() As String = fMinutos.Split(New String() {Car}, StringSplitOptions.None)
         ' Exactly one separator is required, so "2:05" gives 125, returned as text.
-        If vmacrop.Length <> 2 Then
+        If vPartes.Length <> 2 Then
             Return 0
         End If
 
-        Dim Minutos As String = Val(vmacrop(0)) * 60 + Val(vmacrop(1))
+        Dim Minutos As String = Val(vPartes(0)) * 60 + Val(vPartes(1))
         Return Minutos
     End Function
 
