@@ -9,7 +9,7 @@ Public Class cNIE
     ''' <remarks>El origen de los datos es absolutamente indiferente</remarks>
     Public Sub New(ByVal Documento As String)
         MyBase.pValor = Documento.ToUpper.Trim()
-        If Me.NIEValido(pValor) Then
+        If NIEValido(pValor) Then
             pEsValido = True
 
             ' The stored form drops the check letter and left-pads the rest, X included, to 9

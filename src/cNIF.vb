@@ -21,7 +21,7 @@ Public Class cNIF
     Public Sub New(ByVal Documento As String)
         ' Invalid input keeps the upper-cased, trimmed text, and EsValido stays False.
         Me.pValor = Documento.ToUpper.Trim()
-        If Me.NIFValido(Me.pValor) Then
+        If NIFValido(Me.pValor) Then
             pEsValido = True
             ' Blanks before the letter go, as NIFValido trims them, so the number has at most 8
             ' digits and the padding length is never negative. Example: 1234567 L becomes 01234567L.

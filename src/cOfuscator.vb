@@ -1,5 +1,3 @@
-Imports _UtilCr._Comunes
-
 Public Class cOfuscator
 
 

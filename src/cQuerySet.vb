@@ -1,6 +1,5 @@
 Imports System.Collections.Generic
 Imports System.Text
-Imports _UtilCr._Comunes
 Public Class cQuerySet
 
 #Region "Propiedades"
