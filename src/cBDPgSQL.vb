@@ -349,36 +349,36 @@ Public Class cBDPgSQL
     End Property
 
     Public Overrides Function ObtenerTablasYVistas() As _Comunes.cSelect_
-        Dim swl As String = CFD_TABLASYVISTAS
-        Return New _Comunes.cSelect_(Me, swl)
+        Dim sql As String = CFD_TABLASYVISTAS
+        Return New _Comunes.cSelect_(Me, sql)
     End Function
     Public Overrides Function ObtenerTablasYVistasXCadena(ByVal pattern As String) As _Comunes.cSelect_
         ' The pattern is uppercased, trimmed and wrapped in % for a substring match, for example "
         ' cli " becomes "%CLI%". The quotes are written here, so the quoting flag passed to
         ' cUtilCadena.SQL is False.
-        Dim swl As String = CFD_TABLASYVISTAS & " AND UPPER(table_name) LIKE '%" & cUtilCadena.SQL(pattern.ToUpper.Trim, False, -1) & "%' ORDER BY table_name"
+        Dim sql As String = CFD_TABLASYVISTAS & " AND UPPER(table_name) LIKE '%" & cUtilCadena.SQL(pattern.ToUpper.Trim, False, -1) & "%' ORDER BY table_name"
 
-        Return New _Comunes.cSelect_(Me, swl)
+        Return New _Comunes.cSelect_(Me, sql)
     End Function
     Public Overrides Function ObtenerTablas() As _Comunes.cSelect_
-        Dim swl As String = CFD_TABLASYVISTAS & " AND table_type = 'BASE TABLE' ORDER BY table_name"
+        Dim sql As String = CFD_TABLASYVISTAS & " AND table_type = 'BASE TABLE' ORDER BY table_name"
 
-        Return New _Comunes.cSelect_(Me, swl)
+        Return New _Comunes.cSelect_(Me, sql)
     End Function
     Public Overrides Function ObtenerVistas() As _Comunes.cSelect_
-        Dim swl As String = CFD_TABLASYVISTAS & " AND table_type = 'VIEW' ORDER BY table_name"
+        Dim sql As String = CFD_TABLASYVISTAS & " AND table_type = 'VIEW' ORDER BY table_name"
 
-        Return New _Comunes.cSelect_(Me, swl)
+        Return New _Comunes.cSelect_(Me, sql)
     End Function
 
     Public Overrides Function ObtenerColumnasDeTabla(ByVal nbtabla As String) As _Comunes.cSelect_
         ' Both sides are uppercased, so the table name match ignores case.
-        Dim swl As String = CFD_COLUMNAS & " AND UPPER(table_name) = " & cUtilCadena.SQL(nbtabla.ToUpper.Trim, True, -1) & " ORDER BY COLUMN_NAME"
-        Return New _Comunes.cSelect_(Me, swl)
+        Dim sql As String = CFD_COLUMNAS & " AND UPPER(table_name) = " & cUtilCadena.SQL(nbtabla.ToUpper.Trim, True, -1) & " ORDER BY COLUMN_NAME"
+        Return New _Comunes.cSelect_(Me, sql)
     End Function
     Public Overrides Function ObtenerColumnasDeTablaXCadena(ByVal nbtabla As String, ByVal pattern As String) As _Comunes.cSelect_
-        Dim swl As String = CFD_COLUMNAS & " AND UPPER(table_name) = " & cUtilCadena.SQL(nbtabla.ToUpper.Trim, True, -1) & " AND UPPER(COLUMN_NAME) like '%" & cUtilCadena.SQL(pattern.ToUpper.Trim, False, -1) & "%' ORDER BY COLUMN_NAME"
-        Return New _Comunes.cSelect_(Me, swl)
+        Dim sql As String = CFD_COLUMNAS & " AND UPPER(table_name) = " & cUtilCadena.SQL(nbtabla.ToUpper.Trim, True, -1) & " AND UPPER(COLUMN_NAME) like '%" & cUtilCadena.SQL(pattern.ToUpper.Trim, False, -1) & "%' ORDER BY COLUMN_NAME"
+        Return New _Comunes.cSelect_(Me, sql)
     End Function
 
     Default Public Overloads Overrides ReadOnly Property ExisteTabla(ByVal Nombre As String) As Boolean

@@ -426,8 +426,8 @@ Public Class cBDSqlServer
                 ' WHERE 1=0 reads no rows but still makes the server resolve the column and the
                 ' table. Any error, whether a missing column, a missing table or a failed
                 ' connection, comes back as False.
-                Dim slj As String = "SELECT TOP 1 " & Columna & " FROM " & EnTabla & " WHERE 1=0"
-                Dim ds As New cSelect_(Me, slj)
+                Dim txtSql As String = "SELECT TOP 1 " & Columna & " FROM " & EnTabla & " WHERE 1=0"
+                Dim ds As New cSelect_(Me, txtSql)
                 ds.Close()
                 Return True
             Catch
@@ -685,11 +685,11 @@ Public Class cBDSqlServer
             ' WhereCond is appended right after the table name, so it must carry its own WHERE,
             ' for example "WHERE ID=5". DATALENGTH counts bytes. A NULL field or no matching row
             ' gives 0. With several rows, the first one is used.
-            Dim slc As String = "SELECT DATALENGTH(" & FieldName & ") FROM " & _
+            Dim txtSql As String = "SELECT DATALENGTH(" & FieldName & ") FROM " & _
                   TableName & " " & WhereCond
-            Dim df As New cSelect_(Me, slc)
-            If Not df.EOF Then
-                Return CLng(df.CampoNumSiExiste(0, 0))
+            Dim ds As New cSelect_(Me, txtSql)
+            If Not ds.EOF Then
+                Return CLng(ds.CampoNumSiExiste(0, 0))
             Else
                 Return 0
             End If

@@ -7,7 +7,7 @@ Option Explicit On
 <Serializable()> Public Class cCCC
 
     Protected pValor As String
-    Private Shared pArray() As Integer = {1, 2, 4, 8, 5, 10, 9, 7, 3, 6}
+    Private Shared pPesos() As Integer = {1, 2, 4, 8, 5, 10, 9, 7, 3, 6}
     Protected pEsValido As Boolean = False
 
     Protected Sub New()
@@ -38,7 +38,7 @@ Option Explicit On
         Valor = Valor.Trim
         Dim Suma As Integer = 0
         For cont As Integer = 0 To 9
-            Suma += Val(Valor.Chars(cont)) * pArray(cont)
+            Suma += Val(Valor.Chars(cont)) * pPesos(cont)
         Next
         Suma = 11 - (Suma Mod 11)
         Suma = IIf(Suma = 11, 0, IIf(Suma = 10, 1, Suma))

@@ -503,22 +503,22 @@ Error1:
 
         If IsNull(Cadena) Then Return L
 
-        Dim HPr() As String = Cadena.Split(Divisor1)
+        Dim Especificaciones() As String = Cadena.Split(Divisor1)
 
-        For i As Integer = 0 To HPr.Length - 1
-            If Not IsNull(HPr(i)) Then
-                Dim Beta() As String = HPr(i).Split(Divisor2)
-                Dim Nam As String = Beta(0).Trim.ToLower
+        For i As Integer = 0 To Especificaciones.Length - 1
+            If Not IsNull(Especificaciones(i)) Then
+                Dim Partes() As String = Especificaciones(i).Split(Divisor2)
+                Dim Nombre As String = Partes(0).Trim.ToLower
 
-                If Nam IsNot String.Empty Then
-                    Dim Val1 As Object = ""
-                    If Beta.Length > 1 Then Val1 = Beta(1)
-                    For z As Integer = 2 To Beta.Length - 1
-                        Val1 &= Divisor2 & Beta(z)
+                If Nombre IsNot String.Empty Then
+                    Dim Valor As Object = ""
+                    If Partes.Length > 1 Then Valor = Partes(1)
+                    For z As Integer = 2 To Partes.Length - 1
+                        Valor &= Divisor2 & Partes(z)
                     Next
-                    Val1 = Val1.trim
+                    Valor = Valor.trim
 
-                    L(Nam) = Val1
+                    L(Nombre) = Valor
                 End If
             End If
         Next
